@@ -1,0 +1,67 @@
+Partial Class FRegist
+	Inherits System.Windows.Forms.Form
+#Region "Windows Form Designer generated code "
+	Public WithEvents RcvMode4 As System.Windows.Forms.RadioButton
+	Public WithEvents RcvMode3 As System.Windows.Forms.RadioButton
+	Public WithEvents MarkList As System.Windows.Forms.ComboBox
+	Public WithEvents RcvMode1 As System.Windows.Forms.RadioButton
+	Public WithEvents RcvMode2 As System.Windows.Forms.RadioButton
+	Public WithEvents Label_MarkList As System.Windows.Forms.Label
+	Public WithEvents Frame10 As System.Windows.Forms.GroupBox
+	Public WithEvents Option5 As System.Windows.Forms.RadioButton
+	Public WithEvents _SSTab1_TabPage1 As System.Windows.Forms.TabPage
+	Public WithEvents TableName_Label As System.Windows.Forms.Label
+	Public WithEvents FileName_Label As System.Windows.Forms.Label
+	Public WithEvents Label_DatabaseType As System.Windows.Forms.Label
+	Public WithEvents Label_dbPasswd As System.Windows.Forms.Label
+	Public WithEvents Database_Label As System.Windows.Forms.Label
+	Public WithEvents Label_dbUserID As System.Windows.Forms.Label
+	Public WithEvents Label_ExcelFileName As System.Windows.Forms.Label
+	Public WithEvents defTableName As System.Windows.Forms.ComboBox
+	Public WithEvents dbFileType As System.Windows.Forms.TextBox
+	Public WithEvents dbPasswd As System.Windows.Forms.TextBox
+	Public WithEvents defServerName As System.Windows.Forms.TextBox
+	Public WithEvents defDatabaseName As System.Windows.Forms.TextBox
+	Public WithEvents DatabaseType As System.Windows.Forms.ComboBox
+	Public WithEvents dbUserID As System.Windows.Forms.TextBox
+	Public WithEvents subCsvEdit As System.Windows.Forms.Button
+	Public WithEvents MessageFld As System.Windows.Forms.ComboBox
+	Public WithEvents MarkFld As System.Windows.Forms.ComboBox
+	Public WithEvents CollateFld As System.Windows.Forms.ComboBox
+	Public WithEvents Label_Fld1 As System.Windows.Forms.Label
+	Public WithEvents Label_Fld2 As System.Windows.Forms.Label
+	Public WithEvents Frame1 As System.Windows.Forms.GroupBox
+	Public WithEvents _SSTab1_TabPage2 As System.Windows.Forms.TabPage
+	Public WithEvents subCsv1Edit As System.Windows.Forms.Button
+	Public WithEvents mainLinkName As System.Windows.Forms.ComboBox
+	Public WithEvents subLinkName As System.Windows.Forms.ComboBox
+	Public WithEvents Line1 As System.Windows.Forms.Label
+	Public WithEvents Label12 As System.Windows.Forms.Label
+	Public WithEvents Label11 As System.Windows.Forms.Label
+	Public WithEvents Frame4 As System.Windows.Forms.GroupBox
+	Public WithEvents subTableName As System.Windows.Forms.ComboBox
+	Public WithEvents subTableFlag As System.Windows.Forms.CheckBox
+	Public WithEvents Label_subExcelFileName As System.Windows.Forms.Label
+	Public WithEvents Label_subTableName As System.Windows.Forms.Label
+	Public WithEvents _SSTab1_TabPage3 As System.Windows.Forms.TabPage
+	Public WithEvents Label_subTableName2 As System.Windows.Forms.Label
+	Public WithEvents Label_subExcelFileName2 As System.Windows.Forms.Label
+	Public WithEvents subTableFlag2 As System.Windows.Forms.CheckBox
+	Public WithEvents subTableName2 As System.Windows.Forms.ComboBox
+	Public WithEvents subTable1LinkName As System.Windows.Forms.ComboBox
+	Public WithEvents subTable2LinkName As System.Windows.Forms.ComboBox
+	Public WithEvents Line2 As System.Windows.Forms.Label
+	Public WithEvents Label_subTable1LinkName As System.Windows.Forms.Label
+	Public WithEvents Label_subTable2LinkName As System.Windows.Forms.Label
+	Public WithEvents Frame6 As System.Windows.Forms.GroupBox
+	Public WithEvents subCsv2Edit As System.Windows.Forms.Button
+	Public WithEvents _SSTab1_TabPage4 As System.Windows.Forms.TabPage
+	Public WithEvents SSTab1 As System.Windows.Forms.TabControl
+	Public WithEvents CancelButton_Renamed As System.Windows.Forms.Button
+	Public WithEvents Validity As System.Windows.Forms.CheckBox
+	Public WithEvents Ok_Button As System.Windows.Forms.Button
+	Public WithEvents ID As System.Windows.Forms.TextBox
+	Public WithEvents Label_subject As System.Windows.Forms.Label
+	Public WithEvents _Label30_0 As System.Windows.Forms.Label
+#End Region 
+End Class

@@ -20,19 +20,6 @@ Partial Module Module_Main
         Public delNG As Integer
     End Structure
 
-    Public Structure DBFiledDef
-        Dim name As String
-        Dim Size As Integer
-        Dim Type As Integer
-    End Structure
-    Public Structure ExcelFieldDef
-        Dim ExcelName As String
-        Dim DBName As String
-        Dim tableName As String
-        Dim Type As Integer
-        Dim Size As Integer
-        Dim Num As Short
-    End Structure
 
     'メールヘッダーの設定
     Public Function setTextStrH(ByRef tmpStr As String, ByRef tmpStr2 As String) As Short

@@ -5,7 +5,6 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Security
 Imports System.Security.Cryptography
 Imports System.Reflection
-Imports System.Windows
 Imports System.Runtime.InteropServices
 Imports System.Data.Odbc
 Imports System.Data.OleDb
@@ -131,15 +130,6 @@ Partial Module Module_Main
     '--- ADD 2009/08/26  -------------------------------------------------------------------------------------------
     Public AutoFlag As Short
     'Rule.nbs参照用
-    Public Structure rtnInfoCode
-        Dim MailSvrName1 As String
-        Dim Accountname As String
-        Dim Password As String
-        Dim fromname As String
-        Dim Apop As Byte
-        Dim MessageFldName As String
-        Dim HeaderFldName As String
-    End Structure
     Public rtnInfo() As rtnInfoCode
     Public rtnCount As Integer
 

@@ -88,7 +88,7 @@ Public Class FConvert
     Private Sub FConvert_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim objConn As New OleDb.OleDbConnection
         Try
-            objConn.ConnectionString = setDefRennonexConnectionString()
+            objConn.ConnectionString = setDefNbitConnectionString()
             objConn.Open()
             Dim oDr As OleDb.OleDbDataReader
             ' ---------- 定義ファイル読み込み用 ----------
@@ -119,7 +119,7 @@ Public Class FConvert
     Private Sub TargetSetting_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TargetSetting.SelectedIndexChanged
         Dim objConn As New OleDb.OleDbConnection
         Try
-            objConn.ConnectionString = setDefRennonexConnectionString()
+            objConn.ConnectionString = setDefNbitConnectionString()
             objConn.Open()
             Dim oDr As OleDb.OleDbDataReader
             ' ---------- 定義ファイル読み込み用 ----------
@@ -487,7 +487,7 @@ nextFileCnt:
             ' This opens the Jet 4.0 provider directly on defRennonexFile, not through
             ' setDefRennonexConnectionString. Jet 4.0 only loads in a 32-bit process.
             objConn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;" & _
-            "Data Source=" & Trim(defRennonexFile)
+            "Data Source=" & Trim(defNbitFile)
             objConn.Open()
             ' ---------- 定義ファイル読み込み用 ----------
             Dim oCommand As New OleDb.OleDbCommand

@@ -92,7 +92,7 @@ Partial Class FGrid
 		'FGrid
 		'
 		Me.AutoScaleDimensions = New System.Drawing.SizeF(7!, 15!)
-		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
 		Me.ClientSize = New System.Drawing.Size(560, 424)
 		Me.Controls.Add(Me.Info)
 		Me.Controls.Add(Me.Grid)

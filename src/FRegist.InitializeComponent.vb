@@ -698,7 +698,7 @@ Partial Class FRegist
 		Me.SendTest_Button.Text = "テスト送信"
 		Me.SendTest_Button.Enabled = False
 		Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
-		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
 		Me.ClientSize = New System.Drawing.Size(640, 520)
 		Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.Label_SettingName, Me.SettingName, Me.Label_subject, Me.subject, Me._Label30_0, Me.ID, Me.SSTab1, Me.Validity, Me.Ok_Button, Me.CancelButton_Renamed})
 		Me.Font = New System.Drawing.Font("Meiryo UI", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))

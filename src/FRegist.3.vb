@@ -53,8 +53,8 @@ Partial Friend Class FRegist
             End If
 
             ' Same reason as above: Val("") is 0, which would show the Access 2000-2003 entry.
-            ' Stored codes are 0/1 Access, 10/11 Excel, 20/21 SQL Server, 30 Oracle, 40 MySQL. An
-            ' unknown code leaves the text unchanged.
+            ' Stored codes are 0/1 Access, 10/11 Excel, 20/21 SQL Server, 30 Oracle, 40 MySQL, 50
+            ' PostgreSQL. An unknown code leaves the text unchanged.
             If String.IsNullOrEmpty(dbFileType.Text) Then
                 DatabaseType.Text = ""
             Else
@@ -75,6 +75,8 @@ Partial Friend Class FRegist
                         DatabaseType.Text = "Oracle"
                     Case 40
                         DatabaseType.Text = "MySQL(ODBCデータソース)"
+                    Case 50
+                        DatabaseType.Text = "PostgreSQL(ODBCデータソース)"
                 End Select
             End If
 
@@ -363,8 +365,9 @@ Partial Friend Class FRegist
                     Else
                         ApopCheck.CheckState = System.Windows.Forms.CheckState.Unchecked 'チェックOFF
                     End If
-                    MarkFld.Text = drow.Item("MarkFld")
+                    ' CollateFld first: choosing a collate field clears the mark field.
                     CollateFld.Text = drow.Item("CollateFld")
+                    MarkFld.Text = drow.Item("MarkFld")
                     MessageFld.Text = drow.Item("MessageFld")
                     subMode.Text = drow.Item("SubjectMode")
                     defServerName.Text = drow.Item("ServerName")

@@ -16,6 +16,22 @@ Public Class DialogMode
         ' the global is set only for the save and then put back.
         Dim keep As Short = SysFileType
 
+        ' The start copies the system files into the per-user folder only, so the shared folder
+        ' gets a copy of each file it lacks from there; the start ends the program without them.
+        If CommonMode.Checked Then
+            Try
+                System.IO.Directory.CreateDirectory(strCommonAppDataPath)
+                For Each strFile As String In {"bppRule.nbs", "bpReg.nbs", "bppLog.nbs"}
+                    If Not System.IO.File.Exists(strCommonAppDataPath & "\" & strFile) Then
+                        System.IO.File.Copy(strAppDataPath & "\" & strFile, strCommonAppDataPath & "\" & strFile)
+                    End If
+                Next
+            Catch ex As Exception
+                MessageBox.Show("共有フォルダにシステムファイルをコピーできませんでした。" & vbCrLf & strCommonAppDataPath, _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
+            End Try
+        End If
+
         If CommonMode.Checked Then
             SysFileType = 1
         Else

@@ -416,10 +416,10 @@ CharsetError:
             TmpCharset = CheckCharset(tmpMailText).ToLower
 
             ' When CheckCharset reports cp932, shift_jis or nothing, the raw bytes are decoded
-            ' again with the system ANSI code page instead of UTF-8.
+            ' again as Shift_JIS (code page 932) instead of UTF-8.
             Select Case TmpCharset
                 Case "cp932", "shift_jis", ""
-                    tmpMailText = System.Text.Encoding.Default.GetString(tmpByte)
+                    tmpMailText = System.Text.Encoding.GetEncoding(932).GetString(tmpByte)
             End Select
             tmpReturn = tmpMailText
         Else
@@ -505,9 +505,7 @@ CharsetError:
                     Array.Resize(tmpByte, tmpByte.Length + resSize)
                     Array.Copy(restext, 0, tmpByte, oldCnt, restext.Length)
                 End If
-                ' In the SSL branch, the RETR bytes are decoded with the system ANSI code page,
-                ' and no charset check follows.
-                tmpMailText = System.Text.Encoding.Default.GetString(tmpByte)
+                tmpMailText = System.Text.Encoding.UTF8.GetString(tmpByte)
                 tmpCnt = tmpCnt + 1
                 If (tmpMailText.IndexOf(vbCrLf & "." & vbCrLf) + 1) > 0 Then
                     Exit Do
@@ -524,6 +522,11 @@ CharsetError:
                 sslTcpClient.Close()
                 Return ""
             End If
+            ' As in the plain branch: cp932, shift_jis or no charset is decoded as Shift_JIS.
+            Select Case CheckCharset(tmpMailText).ToLower
+                Case "cp932", "shift_jis", ""
+                    tmpMailText = System.Text.Encoding.GetEncoding(932).GetString(tmpByte)
+            End Select
             tmpReturn = tmpMailText
         End If
         '2CYR41

@@ -213,7 +213,8 @@ Public Class MailboxTests
 
     <Fact>
     Public Sub WrongOrMissingPasswordListsNothing()
-        ' The server refuses the password: the session ends and the list stays empty.
+        ' The server refuses the password: the list stays empty, with no message (the form does
+        ' not read getMailHeader's result).
         Profile(ssl:=False, password:="wrong")
         Mailbox(Japanese)
         Dim f As FMailDel = Nothing

@@ -1028,7 +1028,7 @@ Err_Renamed:
         m.BodyPart.Charset = "UTF-8"
         Dim mStream = m.GetDecodedContentStream()
         Dim ss As String = mStream.ReadText(1)
-        If ss = Chr(&HFEFF) Then
+        If ss = ChrW(&HFEFF) Then
             result = mStream.ReadText()
         Else
             result = ss & mStream.ReadText()
@@ -1076,7 +1076,7 @@ Err_Renamed:
         m.BodyPart.Charset = "UTF-8"
         Dim mStream = m.GetDecodedContentStream()
         Dim ss As String = mStream.ReadText(2)
-        If ss = Chr(&HFEFF) Then
+        If ss = ChrW(&HFEFF) Then
             result = mStream.ReadText()
         Else
             result = ss & mStream.ReadText()
@@ -1110,7 +1110,7 @@ Err_Renamed:
         m.BodyPart.Charset = cs
         d = m.GetDecodedContentStream()
         Dim tmp As String = d.ReadText(2)
-        If tmp = Chr(&HFEFF) Then
+        If tmp = ChrW(&HFEFF) Then
             result = d.ReadText()
         Else
             result = d.ReadText()

@@ -649,7 +649,7 @@ Partial Module Module_Main
 						Dim strCodeTmp As String = CheckCharset(b).ToLower
 
 						If strCodeTmp = "cp932" Or strCodeTmp = "shift_jis" Or strCodeTmp = "" Then
-							b = System.Text.Encoding.Default.GetString(aryAllByte)
+							b = System.Text.Encoding.GetEncoding(932).GetString(aryAllByte)
 						End If
 
 						strText1 = b
@@ -1297,7 +1297,7 @@ pass_flg:
 						Dim strCodeTmp As String = CheckCharset(b).ToLower
 						'iso-2022-jp(cp932)以外であれば変換。
 						If strCodeTmp = "cp932" Or strCodeTmp = "shift_jis" Or strCodeTmp = "" Then
-							b = System.Text.Encoding.Default.GetString(aryAllByte)
+							b = System.Text.Encoding.GetEncoding(932).GetString(aryAllByte)
 						End If
 
 						strText1 = b

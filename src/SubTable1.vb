@@ -23,11 +23,11 @@ Module SubTable1
             tmpStr = StripTerminator(TmpMessage)
             FromPos = 0
             FromPos = InStr(FromPos + 1, tmpStr, subExcelField(1).ExcelName)
-            ' i marks where the current block ends. On the first pass it still holds the full
-            ' length, so the first block runs to the end of the text. Later blocks end where the
-            ' next label begins. Example: labels at 10, 50 and 80 in 100 characters give blocks
-            ' 10-99, 50-79 and 80-99.
-            i = Len(tmpStr)
+            ' i marks where the current block ends: where the next label begins, or the text end.
+            ' Example: labels at 10, 50 and 80 in 100 characters give blocks 10-49, 50-79 and
+            ' 80-99.
+            i = InStr(FromPos + 1, tmpStr, subExcelField(1).ExcelName)
+            If i = 0 Then i = Len(tmpStr)
             Do While FromPos > 0
                 ' The block bounds are kept in module-level state while the block is processed.
                 sub2StartPos = FromPos
@@ -466,7 +466,7 @@ getSubExcelFieldName_err:
             ReDim subDBField(schema1.Rows.Count)
             ReDim subfieldData(schema1.Rows.Count)
             subfieldNum = schema1.Rows.Count
-            i = 0
+            i = 1
             For Each workRow In schema1.Rows
                 ' 配列にフィールド名を取得する
                 ' -0.1 -S

@@ -568,7 +568,7 @@ getSubExcelFieldName2Exit:
         End If
         Try
 
-            ' ReDim gives Count + 1 elements. Schema rows are stored from index 0 in row order,
+            ' ReDim gives Count + 1 elements. Schema rows are stored from index 1 in row order,
             ' with name, size and type read from the ColumnName, ColumnSize and ProviderType
             ' columns.
             ReDim subDBField2(schema2.Rows.Count)
@@ -577,7 +577,7 @@ getSubExcelFieldName2Exit:
 
             Dim tmpCol As DataRow
 
-            tmpI1 = 0
+            tmpI1 = 1
             For Each tmpCol In schema2.Rows
                 subDBField2(tmpI1).name = tmpCol("ColumnName")
                 subDBField2(tmpI1).Size = tmpCol("ColumnSize")

@@ -1113,7 +1113,7 @@ Err_Renamed:
         If tmp = ChrW(&HFEFF) Then
             result = d.ReadText()
         Else
-            result = d.ReadText()
+            result = tmp & d.ReadText()
         End If
 
         d = Nothing

@@ -121,9 +121,9 @@ Partial Module Module_Main
                                         sw = New System.IO.StreamWriter(strAttachFolder & strFID & strAttachFileName, False, enc)
                                         Dim bytekConv() As Byte
                                         bytekConv = Convert.FromBase64String(charBody)
-                                        ' The decoded bytes are read with the system default code
-                                        ' page and then re-encoded to Shift-JIS by the writer.
-                                        sw.Write(System.Text.Encoding.Default.GetString(bytekConv))
+                                        ' The decoded bytes are read as code page 932 (the Japanese system code page)
+                                        ' and then re-encoded to Shift-JIS by the writer.
+                                        sw.Write(System.Text.Encoding.GetEncoding(932).GetString(bytekConv))
                                         sw.Close()
                                     End If
                                     Dim i As Short
@@ -298,7 +298,7 @@ Partial Module Module_Main
                                 sw = New System.IO.StreamWriter(strAttachFolder & strFID & strAttachFileName, False, enc)
                                 Dim bytekConv() As Byte
                                 bytekConv = Convert.FromBase64String(charBody)
-                                sw.Write(System.Text.Encoding.Default.GetString(bytekConv))
+                                sw.Write(System.Text.Encoding.GetEncoding(932).GetString(bytekConv))
                                 sw.Close()
                             End If
                             Dim i As Short

@@ -1290,7 +1290,7 @@ pass_flg:
 							salut = ReadMessage(_sslstream)
 							_sslstream.Close()
 							tcpclnt.Close()
-							getMail = 105
+							getMail = -105
 							Exit Function
 						End If
 
@@ -1304,57 +1304,8 @@ pass_flg:
 						strText1 = Replace(strText1, vbCrLf & "." & vbCrLf, vbCrLf)
 						strText1 = AsciiMailSplit(strText1, 0)
 
-						If strHeaderChar <> "" Then
-							If strTransferEncoding = "7bit" Then
-								TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-							ElseIf strTransferEncoding = "quoted-printable" Then
-								TmpMessage = DecodeQP2(strText1, strHeaderChar)
-							ElseIf strTransferEncoding = "base64" Then
-								' For base64, the text up to the first blank line is kept as the
-								' header. The body starts 4 characters after the blank line's CRLF
-								' and is decoded with all CRLFs removed. If there is no blank
-								' line, InStr gives 0, so the header part is empty and the body
-								' starts at character 4.
-								bit7str = Mid(strText1, 1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare))
-								str7bit = Mid(strText1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare) + 4)
-								str7bit = Replace(str7bit, vbCrLf, "", 1, -1, vbBinaryCompare)
-
-								TmpMessage = bit7str & vbCrLf & vbCrLf & ToSjis_ConvB(Base64Decode(str7bit), strHeaderChar) & vbCrLf
-							Else
-								TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-							End If
-						Else
-							If strCharset = DEFAULT_CHARASET Then
-								If strTransferEncoding = "7bit" Then
-									TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-								ElseIf strTransferEncoding = "quoted-printable" Then
-									TmpMessage = DecodeQP2(strText1, strHeaderChar)
-								ElseIf strTransferEncoding = "base64" Then
-									bit7str = Mid(strText1, 1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare))
-									str7bit = Mid(strText1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare) + 4)
-									str7bit = Replace(str7bit, vbCrLf, "", 1, -1, vbBinaryCompare)
-
-									TmpMessage = bit7str & vbCrLf & vbCrLf & ToSjis_ConvB(Base64Decode(str7bit), strHeaderChar) & vbCrLf
-								Else
-									TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-								End If
-							Else
-								'文字コード指定なしの場合はUS-ASCIIとして変換をかける
-								If strTransferEncoding = "7bit" Then
-									TmpMessage = ToSjis_Conv(strText1, "us-ascii")
-								ElseIf strTransferEncoding = "quoted-printable" Then
-									TmpMessage = DecodeQP2(strText1, "us-ascii")
-								ElseIf strTransferEncoding = "base64" Then
-									bit7str = Mid(strText1, 1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare))
-									str7bit = Mid(strText1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare) + 4)
-									str7bit = Replace(str7bit, vbCrLf, "", 1, -1, vbBinaryCompare)
-									TmpMessage = bit7str & vbCrLf & vbCrLf & ToSjis_ConvB(Base64Decode(str7bit), "us-ascii") & vbCrLf
-								Else
-									TmpMessage = ToSjis_Conv(strText1, "us-ascii")
-								End If
-							End If
-						End If
-
+						'Top 判定用メール情報退避
+						TmpMessage = strText1
 
 						If TmpMessage <> "" Then
 							strHeaderFrom = getHeaderFrom()

@@ -1439,15 +1439,6 @@ pass_flg:
 									End If
 									DelCnt = DelCnt + 1
 
-									If lngMailNo = lngMailAllCount Then
-										sendBytes = System.Text.Encoding.UTF8.GetBytes("QUIT" & vbCrLf)
-										_sslstream.Write(sendBytes)
-										_sslstream.Flush()
-										salut = ReadMessage(_sslstream)
-										_sslstream.Close()
-										tcpclnt.Close()
-									End If
-
 									TmpMessage = ""
 								End If
 

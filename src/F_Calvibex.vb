@@ -617,10 +617,11 @@ Partial Class F_Calvibex
 
             ' ソートのキーとなる列番号を引数にする
             Select Case eventArgs.Column
-                ' Column 1 sorts by hidden column 8, and column 7 by hidden column 9.
-                Case 1
+                ' Column 0 (ID) sorts by hidden column 8, and column 6 (Size) by hidden column 9,
+                ' the zero-padded copies.
+                Case 0
                     .ListViewItemSorter = New ListViewItemComparer(8)
-                Case 7
+                Case 6
                     .ListViewItemSorter = New ListViewItemComparer(9)
                 Case Else
                     .ListViewItemSorter = New ListViewItemComparer(eventArgs.Column)

@@ -815,7 +815,7 @@ Partial Module Module_Main
                 rtnInfo(i).rtnCode = 1002
                 ' The error is written to the log before the run is abandoned, because the jump
                 ' skips the normal log call below.
-                addEventLog()
+                addEventLog(i)
                 F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                 GoTo _ErrHandler
 
@@ -828,7 +828,7 @@ Partial Module Module_Main
                 End If
 
                 rtnInfo(i).rtnCode = 1002
-                addEventLog()
+                addEventLog(i)
                 F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                 GoTo _ErrHandler
 
@@ -876,7 +876,7 @@ Partial Module Module_Main
                 If mailRet = -104 Then
                     rtnInfo(i).Result = "データベースファイルが存在しない可能性があります。"
                     rtnInfo(i).rtnCode = 1002
-                    addEventLog()
+                    addEventLog(i)
                     F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                     GoTo _ErrHandler
                 ElseIf mailRet = -105 Then
@@ -885,28 +885,28 @@ Partial Module Module_Main
                 ElseIf mailRet = -110 Then
                     rtnInfo(i).Result = "テータベースにテーブルが見つかりません。"
                     rtnInfo(i).rtnCode = 1002
-                    addEventLog()
+                    addEventLog(i)
                     F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                     GoTo _ErrHandler
 
                 ElseIf mailRet = -111 Then
                     rtnInfo(i).Result = "定義ファイルが見つかりません。"
                     rtnInfo(i).rtnCode = 1002
-                    addEventLog()
+                    addEventLog(i)
                     F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                     GoTo _ErrHandler
 
                 ElseIf mailRet = -112 Then
                     rtnInfo(i).Result = "定義ファイルを確認してください。"
                     rtnInfo(i).rtnCode = 1002
-                    addEventLog()
+                    addEventLog(i)
                     F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                     GoTo _ErrHandler
 
                 ElseIf mailRet = -113 Then
                     rtnInfo(i).Result = "サブテーブル1またはサブテーブル2のテーブル名に予約語が使用されている可能性があります。"
                     rtnInfo(i).rtnCode = 1002
-                    addEventLog()
+                    addEventLog(i)
                     F_Calvibex.lblState.Text = "処理を中止しました。イベントログを確認してください。"
                     GoTo _ErrHandler
 
@@ -916,7 +916,7 @@ Partial Module Module_Main
             ' The trial state is only touched when addEventLog returns a positive value, ModeFlag
             ' is 0 and TrialLevel is 0. The licence note is shown only when setTrialLimitValue
             ' returns 0.
-            retVal2 = addEventLog()
+            retVal2 = addEventLog(i)
 
             If retVal2 > 0 And ModeFlag = 0 Then
                 If TrialLevel = 0 Then
@@ -930,6 +930,7 @@ Partial Module Module_Main
 
             End If
 
+            i = i + 1
         Loop
 
         dr.Close()

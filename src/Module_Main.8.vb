@@ -93,11 +93,11 @@ Partial Module Module_Main
     End Function
 
     ''' <summary>
-    ''' Writes one row for each rtnInfo entry from 0 to rtnCount-1 and returns how many entries had
-    ''' rtnOK &gt; 0. For example, rtnOK values of 2, 0 and 5 return 2. Any error returns 0, even if
-    ''' some rows were already inserted.
+    ''' Writes one row for rtnInfo entry n, or with no n for each entry from 0 to rtnCount-1, and
+    ''' returns how many entries had rtnOK &gt; 0. For example, rtnOK values of 2, 0 and 5 return 2.
+    ''' Any error returns 0, even if some rows were already inserted.
     ''' </summary>
-    Public Function addEventLog() As Short
+    Public Function addEventLog(Optional ByVal n As Integer = -1) As Short
         Dim strAccount As String
         Dim strResult As String
         Dim strSQLCmd As String
@@ -109,7 +109,7 @@ Partial Module Module_Main
             addEventLog = 0
             sqlConn = New OleDbConnection(setEVLogConnectionString)
             sqlConn.Open()
-            For i = 0 To rtnCount - 1
+            For i = If(n < 0, 0, n) To If(n < 0, rtnCount - 1, n)
                 strAccount = New String(rtnInfo(i).Account)
                 If 255 <= strAccount.Length Then
                     strAccount = strAccount.Substring(0, 255)

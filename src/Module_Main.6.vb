@@ -249,6 +249,8 @@ Partial Module Module_Main
 
 			ReceiveData()
 
+			' The rule's APOP setting chooses the login.
+			tmpAuthMeth = Apop
 			If tmpAuthMeth = 0 Then
 				'USERコマンドとパスワードをサーバーに送信する
 				SendData("USER " & strPop3Account & vbCrLf)

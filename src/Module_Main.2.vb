@@ -943,6 +943,9 @@ Partial Module Module_Main
         End If
 
 _ErrHandler:
+        ' A scheduled run that ended early sets its next time too, or Timer1 would start it again
+        ' at once.
+        If autoConnectMode <> 0 And nextExecTime <= Now Then setRASInterval()
 
         Return retVal
 

@@ -51,7 +51,9 @@ Partial Module Module_Main
                     time1 = Date.Parse(rtnInfo(i).execDate)
                     nextExecTime = time1.AddMinutes(autoConnectInterval)
                 Else
-                    nextExecTime = autoConnectTime.AddDays(1)
+                    ' The next daily run is at the set time of day, the first such time after now.
+                    nextExecTime = Date.Today.Add(autoConnectTime.TimeOfDay)
+                    If nextExecTime <= Now Then nextExecTime = nextExecTime.AddDays(1)
                     ClassRegistry.setConnectTimeValue(nextExecTime.ToString)  'RegistryStringに格納
                 End If
 
@@ -66,7 +68,7 @@ Partial Module Module_Main
             End If
 
             '受信処理結果に異常がある場合は、赤文字で表示
-            For i = 1 To rtnCount
+            For i = 0 To rtnCount - 1
                 If rtnInfo(i).rtnCode <> 0 Then
                     .lblState.ForeColor = ColorTranslator.FromOle(RGB(255, 0, 0))
                     Exit Function

@@ -845,7 +845,7 @@ pass_flg:
 			' UidlCopy gets 0 when the run was not cancelled. Otherwise it gets the number before
 			' the message the loop stopped at.
 			If MsgReceiveFlag = 1 Then
-				If cancelFlag = 0 Then
+				If StopFlag = 0 Then
 					rtnByte = UidlCopy(rid, 0)
 				Else
 					rtnByte = UidlCopy(rid, lngMailNo - 1)
@@ -1484,7 +1484,7 @@ pass_end:
 			Next
 
 			If MsgReceiveFlag = 1 Then
-				If cancelFlag = 0 Then
+				If StopFlag = 0 Then
 					rtnByte = UidlCopy(rid, 0)
 				Else
 					rtnByte = UidlCopy(rid, lngMailNo - 1)

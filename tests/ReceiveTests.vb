@@ -17,10 +17,11 @@ Public Class ReceiveTests
         ' The mailbox user of these tests, made here if the servers script has not made it.
         If Not File.ReadAllText("/etc/garteren/users").Contains("receive:") Then
             File.AppendAllText("/etc/garteren/users", "receive:{PLAIN}secret:8:8::" & Box & vbLf)
+            For Each d As String In {"new", "cur", "tmp"}
+                Directory.CreateDirectory(Path.Combine(Box, "Maildir", d))
+            Next
+            Process.Start("chmod", "-R 777 " & Box).WaitForExit()
         End If
-        For Each d As String In {"new", "cur", "tmp"}
-            Directory.CreateDirectory(Path.Combine(Box, "Maildir", d))
-        Next
         For Each f As String In Directory.GetFiles(Path.Combine(Box, "Maildir"), "*", SearchOption.AllDirectories)
             File.Delete(f)
         Next

@@ -1110,10 +1110,10 @@ Err_Renamed:
         m.BodyPart.Charset = cs
         d = m.GetDecodedContentStream()
         Dim tmp As String = d.ReadText(2)
-        If tmp = Chr(&HFEFF) Then
+        If tmp = ChrW(&HFEFF) Then
             result = d.ReadText()
         Else
-            result = d.ReadText()
+            result = tmp & d.ReadText()
         End If
 
         d = Nothing

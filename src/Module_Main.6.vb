@@ -249,6 +249,8 @@ Partial Module Module_Main
 
 			ReceiveData()
 
+			' The rule's APOP setting chooses the login.
+			tmpAuthMeth = Apop
 			If tmpAuthMeth = 0 Then
 				'USERコマンドとパスワードをサーバーに送信する
 				SendData("USER " & strPop3Account & vbCrLf)
@@ -649,7 +651,7 @@ Partial Module Module_Main
 						Dim strCodeTmp As String = CheckCharset(b).ToLower
 
 						If strCodeTmp = "cp932" Or strCodeTmp = "shift_jis" Or strCodeTmp = "" Then
-							b = System.Text.Encoding.Default.GetString(aryAllByte)
+							b = System.Text.Encoding.GetEncoding(932).GetString(aryAllByte)
 						End If
 
 						strText1 = b
@@ -843,7 +845,7 @@ pass_flg:
 			' UidlCopy gets 0 when the run was not cancelled. Otherwise it gets the number before
 			' the message the loop stopped at.
 			If MsgReceiveFlag = 1 Then
-				If cancelFlag = 0 Then
+				If StopFlag = 0 Then
 					rtnByte = UidlCopy(rid, 0)
 				Else
 					rtnByte = UidlCopy(rid, lngMailNo - 1)
@@ -1290,71 +1292,22 @@ pass_flg:
 							salut = ReadMessage(_sslstream)
 							_sslstream.Close()
 							tcpclnt.Close()
-							getMail = 105
+							getMail = -105
 							Exit Function
 						End If
 
 						Dim strCodeTmp As String = CheckCharset(b).ToLower
 						'iso-2022-jp(cp932)以外であれば変換。
 						If strCodeTmp = "cp932" Or strCodeTmp = "shift_jis" Or strCodeTmp = "" Then
-							b = System.Text.Encoding.Default.GetString(aryAllByte)
+							b = System.Text.Encoding.GetEncoding(932).GetString(aryAllByte)
 						End If
 
 						strText1 = b
 						strText1 = Replace(strText1, vbCrLf & "." & vbCrLf, vbCrLf)
 						strText1 = AsciiMailSplit(strText1, 0)
 
-						If strHeaderChar <> "" Then
-							If strTransferEncoding = "7bit" Then
-								TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-							ElseIf strTransferEncoding = "quoted-printable" Then
-								TmpMessage = DecodeQP2(strText1, strHeaderChar)
-							ElseIf strTransferEncoding = "base64" Then
-								' For base64, the text up to the first blank line is kept as the
-								' header. The body starts 4 characters after the blank line's CRLF
-								' and is decoded with all CRLFs removed. If there is no blank
-								' line, InStr gives 0, so the header part is empty and the body
-								' starts at character 4.
-								bit7str = Mid(strText1, 1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare))
-								str7bit = Mid(strText1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare) + 4)
-								str7bit = Replace(str7bit, vbCrLf, "", 1, -1, vbBinaryCompare)
-
-								TmpMessage = bit7str & vbCrLf & vbCrLf & ToSjis_ConvB(Base64Decode(str7bit), strHeaderChar) & vbCrLf
-							Else
-								TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-							End If
-						Else
-							If strCharset = DEFAULT_CHARASET Then
-								If strTransferEncoding = "7bit" Then
-									TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-								ElseIf strTransferEncoding = "quoted-printable" Then
-									TmpMessage = DecodeQP2(strText1, strHeaderChar)
-								ElseIf strTransferEncoding = "base64" Then
-									bit7str = Mid(strText1, 1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare))
-									str7bit = Mid(strText1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare) + 4)
-									str7bit = Replace(str7bit, vbCrLf, "", 1, -1, vbBinaryCompare)
-
-									TmpMessage = bit7str & vbCrLf & vbCrLf & ToSjis_ConvB(Base64Decode(str7bit), strHeaderChar) & vbCrLf
-								Else
-									TmpMessage = ToSjis_Conv(strText1, strHeaderChar)
-								End If
-							Else
-								'文字コード指定なしの場合はUS-ASCIIとして変換をかける
-								If strTransferEncoding = "7bit" Then
-									TmpMessage = ToSjis_Conv(strText1, "us-ascii")
-								ElseIf strTransferEncoding = "quoted-printable" Then
-									TmpMessage = DecodeQP2(strText1, "us-ascii")
-								ElseIf strTransferEncoding = "base64" Then
-									bit7str = Mid(strText1, 1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare))
-									str7bit = Mid(strText1, InStr(strText1, vbCrLf & vbCrLf, vbBinaryCompare) + 4)
-									str7bit = Replace(str7bit, vbCrLf, "", 1, -1, vbBinaryCompare)
-									TmpMessage = bit7str & vbCrLf & vbCrLf & ToSjis_ConvB(Base64Decode(str7bit), "us-ascii") & vbCrLf
-								Else
-									TmpMessage = ToSjis_Conv(strText1, "us-ascii")
-								End If
-							End If
-						End If
-
+						'Top 判定用メール情報退避
+						TmpMessage = strText1
 
 						If TmpMessage <> "" Then
 							strHeaderFrom = getHeaderFrom()
@@ -1488,15 +1441,6 @@ pass_flg:
 									End If
 									DelCnt = DelCnt + 1
 
-									If lngMailNo = lngMailAllCount Then
-										sendBytes = System.Text.Encoding.UTF8.GetBytes("QUIT" & vbCrLf)
-										_sslstream.Write(sendBytes)
-										_sslstream.Flush()
-										salut = ReadMessage(_sslstream)
-										_sslstream.Close()
-										tcpclnt.Close()
-									End If
-
 									TmpMessage = ""
 								End If
 
@@ -1540,7 +1484,7 @@ pass_end:
 			Next
 
 			If MsgReceiveFlag = 1 Then
-				If cancelFlag = 0 Then
+				If StopFlag = 0 Then
 					rtnByte = UidlCopy(rid, 0)
 				Else
 					rtnByte = UidlCopy(rid, lngMailNo - 1)

@@ -87,6 +87,9 @@ Partial Class FRegist
             AttachSaveField3.SelectedIndex = -1                     '添付ファイル保存フィールド３
             AttachSaveField4.SelectedIndex = -1                     '添付ファイル保存フィールド４
             AttachSaveField5.SelectedIndex = -1                     '添付ファイル保存フィールド5
+            SendErrorMail.CheckState = CheckState.Unchecked          'エラーメール送信
+            FromAddress.Text = "" : ToAddress.Text = "" : SMTPServer.Text = "" : SMTPPort.Text = ""
+            SMTPAuth.CheckState = CheckState.Unchecked : SMTPAccount.Text = "" : SMTPPasswd.Text = ""
         Catch ex As Exception
         End Try
     End Sub

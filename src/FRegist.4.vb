@@ -63,7 +63,7 @@ Partial Class FRegist
             MessageFld.SelectedIndex = -1                           'メッセージボディー
             CollateFld.SelectedIndex = -1                           '集計区分のフィールド
             MarkFld.SelectedIndex = -1                              '件名マークのフィールド
-            CollateFld.Text = "" : MarkFld.Text = ""                 'no items: SelectedIndex -1 keeps the text
+            MessageFld.Text = "" : CollateFld.Text = "" : MarkFld.Text = ""   'no items: SelectedIndex -1 keeps the text
             subTableFlag.CheckState = CheckState.Unchecked          '子テーブルの登録の有無
             subTableName.Text = ""                                  '子テーブル１のテーブル名
             subTableName.SelectedIndex = -1                         '子テーブル１のテーブルインデックス

@@ -46,7 +46,7 @@ Partial Module Module_Main
         ' MessageID saving and the summary below.
         Try
             If System.IO.Directory.Exists(strConvertFolder) = False Then
-                rtn = 100
+                ConvertMail = 100
                 Exit Function
             End If
 

@@ -386,7 +386,7 @@ Partial Module Module_Main
                                 Catch ex As Exception
                                     blReadError = True
                                 End Try
-                            Case 13
+                            Case 13, 22, 18 ' 22, 18: ODBC VarChar, Text
                                 Try
                                     If fieldData(fldx).IndexOf(Chr(10)) = 0 Then
                                         nrow.Item(fldName) = fieldData(fldx).Substring(1).ToString

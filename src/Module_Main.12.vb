@@ -583,7 +583,7 @@ SKIP:
                                         End If
                                     Next
                                 Case 40
-                                    If tmpType = 12 Then
+                                    If tmpType = 12 Or tmpType = 18 Then
                                         For nextNo = lineNo + 1 To mailTextNo
                                             If mailNo(nextNo) = fieldNo Then
                                                 rtnData = rtnData & vbLf & mailText(nextNo)
@@ -592,7 +592,7 @@ SKIP:
                                                 nextNo = mailTextNo
                                             End If
                                         Next
-                                    ElseIf tmpType = 13 AndAlso tmpSize > 255 Then
+                                    ElseIf (tmpType = 13 Or tmpType = 22) AndAlso tmpSize > 255 Then
                                         For nextNo = lineNo + 1 To mailTextNo
                                             If mailNo(nextNo) = fieldNo Then
                                                 rtnData = rtnData & vbLf & mailText(nextNo)
@@ -661,7 +661,7 @@ SKIP:
                                     End If
                                 Next
                             Case 40
-                                If tmpType = 12 Then
+                                If tmpType = 12 Or tmpType = 18 Then
                                     For nextNo = lineNo + 1 To mailTextNo
                                         If mailNo(nextNo) = fieldNo Then
                                             rtnData = rtnData & vbLf & mailText(nextNo)
@@ -670,7 +670,7 @@ SKIP:
                                             nextNo = mailTextNo
                                         End If
                                     Next
-                                ElseIf tmpType = 13 AndAlso tmpSize > 255 Then
+                                ElseIf (tmpType = 13 Or tmpType = 22) AndAlso tmpSize > 255 Then
                                     For nextNo = lineNo + 1 To mailTextNo
                                         If mailNo(nextNo) = fieldNo Then
                                             rtnData = rtnData & vbLf & mailText(nextNo)

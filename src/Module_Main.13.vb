@@ -126,7 +126,7 @@ Partial Module Module_Main
 						Case 40 : 
 							'''  10: char(256)～; 11: varchar(256)～; 12: blob sub type text; 13:clob のフィールドの処理
 
-                            If tmpType = 12 Then
+                            If tmpType = 12 Or tmpType = 18 Then
                                 For i = iCnt + 1 To mailTextNo
                                     If mailNo(i) = tmpListNo Then
                                         rtnValue = rtnValue & vbLf & mailText(i)
@@ -136,7 +136,7 @@ Partial Module Module_Main
                                     End If
                                 Next i
                                 startNo = iCnt
-                            ElseIf tmpType = 13 Then
+                            ElseIf tmpType = 13 Or tmpType = 22 Then
                                 If tmpSize > 255 Then
                                     For i = iCnt + 1 To mailTextNo
                                         If mailNo(i) = tmpListNo Then

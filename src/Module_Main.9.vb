@@ -440,7 +440,9 @@ Partial Module Module_Main
                                     completeJobFlag = True
                                 End Try
 
-                            Case OleDb.OleDbType.IUnknown
+                            ' 22 and 18 are ODBC VarChar and Text, as MariaDB's and the ANSI MySQL
+                            ' drivers give text columns.
+                            Case OleDb.OleDbType.IUnknown, 22, 18
                                 Try
                                     If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
                                         tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)

@@ -819,7 +819,7 @@ getSubExcelFieldName_err:
                                 Catch ex As Exception
                                     errFlag = True
                                 End Try
-                            Case 13
+                            Case 13, 22, 18 ' 22, 18: ODBC VarChar, Text
                                 Try
                                     If subfieldData(i).IndexOf(ControlChars.Lf) = 0 Then
                                         workRow.Item(fieldName) = subfieldData(i).Substring(1).ToString

@@ -919,7 +919,7 @@ getSubExcelFieldName2Exit:
                                     isReadOnly = True
                                 End Try
 
-                            Case 13
+                            Case 13, 22, 18 ' 22, 18: ODBC VarChar, Text
 
                                 Try
                                     If subfieldData2(tmpI1).IndexOf(ControlChars.Lf) = 0 Then

@@ -421,6 +421,8 @@ Line10:
                 Else
                     rtnInfo(tmpCount).Result = CType(OKflag & "通正常処理。" & NGflag & "通エラー。", Char())
                 End If
+            ElseIf NGflag > 0 Then
+                rtnInfo(tmpCount).Result = CType(NGflag & "通エラー。", Char())
             End If
             ' Result is a Char array, so it is rebuilt with New String and RTrim to test for empty
             ' text.

@@ -76,7 +76,7 @@ Partial Module Module_Main
                     Case 30
                         sqlStr = "UPDATE " & Trim(tableName) & " SET " & MarkFldName & "=? WHERE " & CollateFldName & "=?"
                         q = q + 1
-                    Case 40
+                    Case 40, 50
                         sqlStr = "UPDATE " & Trim(tableName) & " SET " & MarkFldName & "=? WHERE " & CollateFldName & "=?"
                         q = q + 1
                     Case 10, 11
@@ -154,7 +154,7 @@ Partial Module Module_Main
                         Case 30
                             sqlStr = "UPDATE " & Trim(tableName) & " SET " & MarkFldName & "= 1 WHERE " & CollateFldName & "=?"
                             q = q + 1
-                        Case 40
+                        Case 40, 50
                             sqlStr = "UPDATE " & Trim(tableName) & " SET " & MarkFldName & "= 1 WHERE " & CollateFldName & "=?"
                             q = q + 1
                         Case 10, 11
@@ -252,7 +252,7 @@ Partial Module Module_Main
                 Case 30
                     sqlStr = "UPDATE " & tableName.Trim & " SET " & MarkFldName & "= 1 WHERE " & CollateFldName & "=?"
                     q = q + 1
-                Case 40
+                Case 40, 50
                     sqlStr = "UPDATE " & tableName.Trim & " SET " & MarkFldName & "= 1 WHERE " & CollateFldName & "=?"
                     q = q + 1
                 Case 10, 11

@@ -51,13 +51,6 @@ Partial Module Module_Main
             'メールアドレスが一致すれば、返信処理は完了。
 
             '返信先更新SQL文の設定　'20150302
-            If dbFileTypeFlag = 10 Or dbFileTypeFlag = 11 Then
-                ' The shared tableName itself is rewritten to the [name$] form. That is why the 10
-                ' and 11 statements below use it without adding brackets. CollateMailData2 builds
-                ' the same form inline and leaves tableName unchanged.
-                tableName = "[" & Trim(tableName) & "$]"
-            End If
-
             ' cnt is the last index, not the count, so the last line shows 100%. With 5 lines cnt
             ' is 4 and cnt1 runs 0 to 4, giving 0, 25, 50, 75 and 100%.
             Dim cnt As Integer = values.GetUpperBound(0)
@@ -80,7 +73,7 @@ Partial Module Module_Main
                         sqlStr = "UPDATE " & Trim(tableName) & " SET " & MarkFldName & "=? WHERE " & CollateFldName & "=?"
                         q = q + 1
                     Case 10, 11
-                        sqlStr = "UPDATE " & Trim(tableName) & " SET [" & MarkFldName & "]=? WHERE [" & CollateFldName & "]=?"
+                        sqlStr = "UPDATE [" & Trim(tableName) & "$] SET [" & MarkFldName & "]=? WHERE [" & CollateFldName & "]=?"
                         q = q + 1
                     Case Else
                 End Select
@@ -158,7 +151,7 @@ Partial Module Module_Main
                             sqlStr = "UPDATE " & Trim(tableName) & " SET " & MarkFldName & "= 1 WHERE " & CollateFldName & "=?"
                             q = q + 1
                         Case 10, 11
-                            sqlStr = "UPDATE " & Trim(tableName) & " SET [" & MarkFldName & "]= 1 WHERE [" & CollateFldName & "]=?"
+                            sqlStr = "UPDATE [" & Trim(tableName) & "$] SET [" & MarkFldName & "]= 1 WHERE [" & CollateFldName & "]=?"
                             q = q + 1
                         Case Else
 

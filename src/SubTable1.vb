@@ -20,7 +20,10 @@ Module SubTable1
         Dim FromPos As Integer
         tmpStr = ""
         Try
-            tmpStr = StripTerminator(TmpMessage)
+            ' A line break ends the text: the last block stops one character short of the end,
+            ' which would be its last character in a body that came trimmed (8bit). SubTable2
+            ' reads the same text.
+            tmpStr = StripTerminator(TmpMessage) & vbCrLf
             FromPos = 0
             FromPos = InStr(FromPos + 1, tmpStr, subExcelField(1).ExcelName)
             ' i marks where the current block ends: where the next label begins, or the text end.

@@ -7,7 +7,7 @@ Module SubTable2
 
         Dim i1, i2, i4 As Integer
         Dim tmp1 As Short
-        Dim SubTmpMessage As String = ""
+        Dim SubTmpMessage As String = vbCrLf   ' as SubTable1 ends the text
         Dim MailBuf As String = ""
         Dim addResult, addCount As Integer
         Try

@@ -46,7 +46,7 @@ Partial Module Module_Main
         ' MessageID saving and the summary below.
         Try
             If System.IO.Directory.Exists(strConvertFolder) = False Then
-                rtn = 100
+                ConvertMail = 100
                 Exit Function
             End If
 
@@ -421,6 +421,8 @@ Line10:
                 Else
                     rtnInfo(tmpCount).Result = CType(OKflag & "通正常処理。" & NGflag & "通エラー。", Char())
                 End If
+            ElseIf NGflag > 0 Then
+                rtnInfo(tmpCount).Result = CType(NGflag & "通エラー。", Char())
             End If
             ' Result is a Char array, so it is rebuilt with New String and RTrim to test for empty
             ' text.

@@ -20,7 +20,10 @@ Module SubTable1
         Dim FromPos As Integer
         tmpStr = ""
         Try
-            tmpStr = StripTerminator(TmpMessage)
+            ' A line break ends the text: the last block stops one character short of the end,
+            ' which would be its last character in a body that came trimmed (8bit). SubTable2
+            ' reads the same text.
+            tmpStr = StripTerminator(TmpMessage) & vbCrLf
             FromPos = 0
             FromPos = InStr(FromPos + 1, tmpStr, subExcelField(1).ExcelName)
             ' i marks where the current block ends: where the next label begins, or the text end.
@@ -819,7 +822,7 @@ getSubExcelFieldName_err:
                                 Catch ex As Exception
                                     errFlag = True
                                 End Try
-                            Case 13
+                            Case 13, 22, 18 ' 22, 18: ODBC VarChar, Text
                                 Try
                                     If subfieldData(i).IndexOf(ControlChars.Lf) = 0 Then
                                         workRow.Item(fieldName) = subfieldData(i).Substring(1).ToString

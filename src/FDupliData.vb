@@ -118,11 +118,15 @@ Friend Class FDupliData
 
 
             Select Case dbFileTypeFlag
-                Case 0, 1, 20, 21, 30, 40
+                Case 0, 1, 20, 21, 30
                     '20=dBase,21=Firebird
                     cmd.CommandText = "DELETE FROM " & strdbTable & " WHERE (((" & _
                     strdbTable & ".[" & strdbField & "]) In (SELECT [" & strdbField & "] FROM [" & _
                     strdbTable & "] As Tmp GROUP BY [" & strdbField & "] HAVING Count(*)>1 )))"
+                Case 40, 50
+                    ' No brackets here, and MySQL deletes only through a derived table of the same table.
+                    cmd.CommandText = "DELETE FROM " & strdbTable & " WHERE " & strdbField & " IN (SELECT " & strdbField & " FROM (SELECT " & _
+                    strdbField & " FROM " & strdbTable & " GROUP BY " & strdbField & " HAVING Count(*)>1) Tmp)"
                 Case 10, 11
                     'MS-Access97,2000
                     cmd.CommandText = "DELETE FROM [" & strdbTable & "$] WHERE (((" & _
@@ -166,7 +170,7 @@ Friend Class FDupliData
             'DELETE文の作成
             'I.e. DELETE FROM Table1 WHERE ID = ?
             Select Case dbFileTypeFlag
-                Case 0, 1, 20, 21, 30, 40
+                Case 0, 1, 20, 21, 30, 40, 50
                     '20=dBase
                     cmd.CommandText = "DELETE FROM " & strdbTable & " WHERE ID = ?"
                     cmd.Parameters.AddWithValue("ID", DataGridView1.CurrentRow.Cells.Item("ID").Value)
@@ -196,7 +200,9 @@ Friend Class FDupliData
         End If
 
         Dim rowindex As Integer = DataGridView1.CurrentRow.Index
-        DataGridView1.Rows.RemoveAt(rowindex)
+        ' The bound row is removed through the binding with no current cell: Mono's Rows.RemoveAt leaves the data row and shows another row gone.
+        DataGridView1.CurrentCell = Nothing
+        BindingContext(DataGridView1.DataSource).RemoveAt(rowindex)
 
 
 

@@ -107,8 +107,8 @@ Friend Class FErrorLog
 
     Private Sub DataGridView1_UserDeletingRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DataGridView1.UserDeletingRow
 
-        ' The grid removes the row itself once this handler returns.
-        DataGridView1SelectedDelete()
+        ' The grid removes the row itself once this handler returns, unless the delete is cancelled.
+        e.Cancel = Not DataGridView1SelectedDelete()
 
     End Sub
 
@@ -116,15 +116,17 @@ Friend Class FErrorLog
 
         ' The database delete must run while CurrentRow still points at the chosen row. Removing
         ' the grid row first would move CurrentRow and delete a different ID.
-        DataGridView1SelectedDelete()
+        If Not DataGridView1SelectedDelete() Then Exit Sub
         Dim n As Integer = DataGridView1.CurrentRow.Index
-        DataGridView1.Rows.RemoveAt(n)
+        ' The bound row is removed through the binding with no current cell: Mono's Rows.RemoveAt leaves the data row and shows another row gone.
+        DataGridView1.CurrentCell = Nothing
+        BindingContext(DataGridView1.DataSource).RemoveAt(n)
 
     End Sub
 
-    Private Sub DataGridView1SelectedDelete()
+    Private Function DataGridView1SelectedDelete() As Boolean
 
-        If MessageBox.Show("選択した行を削除してよろしいですか？", _AssemblyName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Exit Sub
+        If MessageBox.Show("選択した行を削除してよろしいですか？", _AssemblyName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Cancel Then Return False
 
         Dim Cn As New OleDbConnection
         Dim OleCommand As New OleDbCommand
@@ -142,12 +144,13 @@ Friend Class FErrorLog
 
         Catch ex As Exception
             MessageBox.Show("エラーメールログ削除の際に何らかのエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         Finally
             If Not Cn Is Nothing Then Cn.Close()
 
         End Try
-
-    End Sub
+        Return True
+    End Function
 
 	Public Sub mnuExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuExit.Click
 		Me.Close()

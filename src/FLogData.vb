@@ -88,7 +88,7 @@ Friend Class FLogData
 
             Dim rowsAffected As Integer = oleDbDacom.ExecuteNonQuery()
 
-            Me.DataGridView1.DataSource = ""
+            Me.DataGridView1.DataSource = Nothing
             Me.DataGridView1.Refresh()
 
             MessageBox.Show("イベントログを全て削除しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -119,10 +119,10 @@ Friend Class FLogData
     ''' The Delete key in the grid runs the same confirmed database delete as the menu.
     ''' </summary>
     Private Sub DataGridView1_UserDeletingRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowCancelEventArgs) Handles DataGridView1.UserDeletingRow
-        DataGridView1SelectedDelete()
+        e.Cancel = Not DataGridView1SelectedDelete()
     End Sub
-    Private Sub DataGridView1SelectedDelete()
-        If MessageBox.Show("選択した行を削除してよろしいですか？", _AssemblyName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.Cancel Then Exit Sub
+    Private Function DataGridView1SelectedDelete() As Boolean
+        If MessageBox.Show("選択した行を削除してよろしいですか？", _AssemblyName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.Cancel Then Return False
 
         Dim oleDbcon As New OleDbConnection
         Dim oleDbDacom As New OleDbCommand
@@ -140,18 +140,22 @@ Friend Class FLogData
 
         Catch ex As Exception
             MessageBox.Show("イベントログ削除の際に何らかのエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         Finally
             If oleDbcon IsNot Nothing Then
                 oleDbcon.Close()
             End If
         End Try
-    End Sub
+        Return True
+    End Function
 
     Private Sub mnuDelete_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuDelete.Click
-        DataGridView1SelectedDelete()
+        If Not DataGridView1SelectedDelete() Then Exit Sub
 
         Dim nRCIndex As Integer = Me.DataGridView1.CurrentRow.Index
-        Me.DataGridView1.Rows.RemoveAt(nRCIndex)
+        ' The bound row is removed through the binding with no current cell: Mono's Rows.RemoveAt leaves the data row and shows another row gone.
+        Me.DataGridView1.CurrentCell = Nothing
+        Me.BindingContext(Me.DataGridView1.DataSource).RemoveAt(nRCIndex)
 
     End Sub
 

@@ -176,7 +176,9 @@ Friend Class FLookDb
         Dim _Row As Integer = DataGridView1.CurrentRow.Index
 
         ' データグリットビューからの削除
-        DataGridView1.Rows.RemoveAt(_Row)
+        ' The bound row is removed through the binding with no current cell: Mono's Rows.RemoveAt leaves the data row and shows another row gone.
+        DataGridView1.CurrentCell = Nothing
+        BindingContext(DataGridView1.DataSource).RemoveAt(_Row)
 
     End Sub
 	

@@ -158,10 +158,10 @@ Friend Class FLookDbMnu
             Select Case dbFileTypeFlag
                 Case 10, 11
                     cmSC.CommandText = "UPDATE [" & TargetTable.Text & "$] SET " & TargetField.Text & " = " & _
-                                            TargetField.Text.Trim                                                   '# excel
+                                            "Trim(" & TargetField.Text & ")"                                        '# excel
                 Case Else
                     cmSC.CommandText = "UPDATE " & TargetTable.Text & " SET " & TargetField.Text & " = " & _
-                                            TargetField.Text.Trim                                                     '# Access
+                                            "Trim(" & TargetField.Text & ")"                                          '# Access
             End Select
             '## excelファイルのシート名を整理するロジック 2005/11/11 ↑
 
@@ -197,6 +197,8 @@ Friend Class FLookDbMnu
         End If
 
         FDupliData.ShowDialog()
+        ' The viewers are made anew each time: Mono's grid fails to bind again in a form already shown.
+        FDupliData.Dispose()
 
     End Sub
 
@@ -247,6 +249,7 @@ Friend Class FLookDbMnu
 
         Cursor.Current = Cursors.WaitCursor
         FLookDb.ShowDialog()
+        FLookDb.Dispose()
     End Sub
 
     Private Sub TargetField_DropDown(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles TargetField.DropDown
@@ -267,9 +270,10 @@ Friend Class FLookDbMnu
         Try
             conTargetField.ConnectionString = setConnString(info1.Text, info1.Text, info2.Text, tmpUid.Text, tmpPass.Text)
             conTargetField.Open()
+            TargetField.Items.Clear()
             Dim i As Integer
             Select Case dbFileTypeFlag
-                Case 0, 1, 20, 21, 30, 40
+                Case 0, 1, 20, 21, 30, 40, 50
                     cmdTargetField = New OleDbCommand("SELECT * FROM " & TargetTable.Text, conTargetField)
                     drTargetField = cmdTargetField.ExecuteReader()
                     For i = 0 To drTargetField.FieldCount - 1
@@ -380,7 +384,7 @@ Friend Class FLookDbMnu
                         InfoLabel2.Text = ""
                         info2.Text = ""
                         TableLabel.Text = "テーブル名"
-                    Case 40    ' DBタイプがDB2 の場合
+                    Case 40, 50    ' DBタイプがDB2 の場合
                         InfoLabel1.Text = "データベース名"
                         info1.Text = EXreader("ServerName").ToString
                         InfoLabel2.Text = ""
@@ -428,7 +432,7 @@ Friend Class FLookDbMnu
             cn.ConnectionString = setConnString(info1.Text, info1.Text, info2.Text, tmpUid.Text, tmpPass.Text)
             cn.Open()
             Select Case dbFileTypeFlag
-                Case 0, 1, 20, 21, 30, 40
+                Case 0, 1, 20, 21, 30, 40, 50
                     cm = New OleDbCommand("SELECT " & TargetField.Text & " FROM " & TargetTable.Text, cn)
                     rd = cm.ExecuteReader
                     If rd.GetFieldType(0).ToString <> "System.Boolean" Then
@@ -445,6 +449,7 @@ Friend Class FLookDbMnu
             End If
         End Try
         FTrueData.ShowDialog()
+        FTrueData.Dispose()
 
     End Sub
 

@@ -62,17 +62,19 @@ Public Class FReceiveLog
 
     Private Sub mnuDelete_Click(sender As Object, e As EventArgs) Handles mnuDelete.Click
         '選択レコード削除メニュー動作
-        DataGridView1SelectedDelete()
+        If Not DataGridView1SelectedDelete() Then Exit Sub
         ' The delete routine reads CurrentRow to find MailNo, so it has to run before the grid row
         ' is removed.
         Dim RowIndex As Integer = DataGridView1.CurrentRow.Index
-        DataGridView1.Rows.RemoveAt(RowIndex)
+        ' The bound row is removed through the binding with no current cell: Mono's Rows.RemoveAt leaves the data row and shows another row gone.
+        DataGridView1.CurrentCell = Nothing
+        BindingContext(DataGridView1.DataSource).RemoveAt(RowIndex)
     End Sub
 
-    Private Sub DataGridView1SelectedDelete()
+    Private Function DataGridView1SelectedDelete() As Boolean
         '選択レコードを削除するかどうかを確認するダイアログ
         If MessageBox.Show("選択した行を削除してよろしいですか？", _AssemblyName, MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Cancel Then
-            Exit Sub
+            Return False
         End If
 
         'メールログレコードを削除する処理
@@ -89,11 +91,12 @@ Public Class FReceiveLog
             Dim count As Integer = cmRL.ExecuteNonQuery
         Catch ex As Exception
             MessageBox.Show("受信メールログ削除の際に何らかのエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-
+            Return False
         Finally
             If Not cnRL Is Nothing Then cnRL.Close()
         End Try
-    End Sub
+        Return True
+    End Function
 
     Private Sub mnuAllDel_Click(sender As Object, e As EventArgs) Handles mnuAllDel.Click
         '全レコード削除
@@ -108,7 +111,7 @@ Public Class FReceiveLog
             cnRL.Open()
             cmRL.CommandText = "DELETE From receiveLog"
             Dim count As Integer = cmRL.ExecuteNonQuery
-            DataGridView1.DataSource = ""
+            DataGridView1.DataSource = Nothing
             DataGridView1.Refresh()
             MessageBox.Show("受信メールログを全て削除しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
@@ -134,9 +137,11 @@ Public Class FReceiveLog
             Dim daRealAPI As New OleDb.OleDbDataAdapter(strGetSQL, cnRL)
             daRealAPI.Fill(dtSetR, "RLog")
 
+            ' No auto-size while the columns are bound: Resize has already set AllCells, and Mono's grid
+            ' then fails to bind.
+            DataGridView1.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
             DataGridView1.DataSource = dtSetR.Tables("RLog")
 
-            DataGridView1.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
             ColumnsWidthControl()
         Catch ex As Exception
             MessageBox.Show(ex.ToString)

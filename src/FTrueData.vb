@@ -265,12 +265,14 @@ Friend Class FTrueData
                               & " WHERE " _
                               & strdbField _
                               & " = 1"
+                Case Else
+                    cm.CommandText = "DELETE FROM " & strdbTable & " WHERE " & strdbField & "=True"
             End Select
 
 
             ReturnCode = cm.ExecuteNonQuery
 
-            DataGridView1.DataSource = ""
+            DataGridView1.DataSource = Nothing
             DataGridView1.Refresh()
 
             MessageBox.Show("全てのデータを削除しました。", _
@@ -352,7 +354,7 @@ Friend Class FTrueData
                 Case 30
                     cmgrid.CommandText = "DELETE FROM " & strdbTable _
                         & " WHERE ID = ?"
-                Case 40
+                Case 40, 50
                     cmgrid.CommandText = "DELETE FROM " & strdbTable _
                         & " WHERE ID = ?"
 
@@ -368,7 +370,7 @@ Friend Class FTrueData
                             _AssemblyName, _
                             MessageBoxButtons.OK, _
                              MessageBoxIcon.Hand)
-
+            Return False
 
         Finally
             If cngrid IsNot Nothing Then
@@ -389,7 +391,9 @@ Friend Class FTrueData
             Exit Sub
         End If
         selectedRowIndex = DataGridView1.CurrentRow.Index
-        DataGridView1.Rows.RemoveAt(selectedRowIndex)
+        ' The bound row is removed through the binding with no current cell: Mono's Rows.RemoveAt leaves the data row and shows another row gone.
+        DataGridView1.CurrentCell = Nothing
+        BindingContext(DataGridView1.DataSource).RemoveAt(selectedRowIndex)
 
 
     End Sub

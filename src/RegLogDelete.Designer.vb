@@ -62,7 +62,6 @@ Partial Class RegLogDelete
         Me.LogDays1.Name = "LogDays1"
         Me.LogDays1.Size = New System.Drawing.Size(70, 23)
         Me.LogDays1.TabIndex = 2
-        Me.LogDays1.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.LogDays1.Value = New Decimal(New Integer() {30, 0, 0, 0})
         '
         'Label2
@@ -91,7 +90,6 @@ Partial Class RegLogDelete
         Me.LogDays2.Name = "LogDays2"
         Me.LogDays2.Size = New System.Drawing.Size(70, 23)
         Me.LogDays2.TabIndex = 5
-        Me.LogDays2.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.LogDays2.Value = New Decimal(New Integer() {30, 0, 0, 0})
         '
         'Label3
@@ -120,7 +118,6 @@ Partial Class RegLogDelete
         Me.LogDays3.Name = "LogDays3"
         Me.LogDays3.Size = New System.Drawing.Size(70, 23)
         Me.LogDays3.TabIndex = 8
-        Me.LogDays3.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.LogDays3.Value = New Decimal(New Integer() {30, 0, 0, 0})
         '
         'Label4

@@ -1,8 +1,9 @@
 -- Makes bppLog.nbs
+-- DATE, account (eventLog) and Subject (errorLog) are cased as FLogData and FErrorLog name their grid columns: Mono finds a grid column by its exact name.
 CREATE TABLE eventLog (
 ID INTEGER PRIMARY KEY AUTOINCREMENT,
-[Date] DATETIME,
-Account TEXT(255),
+[DATE] DATETIME,
+account TEXT(255),
 Result TEXT(255),
 subject TEXT(255),
 rtnOK Long,
@@ -14,7 +15,7 @@ CREATE TABLE errorLog (
 ID INTEGER PRIMARY KEY AUTOINCREMENT,
 ErrorCode Long,
 [Date] DATETIME,
-subject TEXT(255),
+Subject TEXT(255),
 [From] TEXT(255),
 [To] TEXT(255),
 Header MEMO,

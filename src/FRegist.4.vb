@@ -63,6 +63,7 @@ Partial Class FRegist
             MessageFld.SelectedIndex = -1                           'メッセージボディー
             CollateFld.SelectedIndex = -1                           '集計区分のフィールド
             MarkFld.SelectedIndex = -1                              '件名マークのフィールド
+            CollateFld.Text = "" : MarkFld.Text = ""                 'no items: SelectedIndex -1 keeps the text
             subTableFlag.CheckState = CheckState.Unchecked          '子テーブルの登録の有無
             subTableName.Text = ""                                  '子テーブル１のテーブル名
             subTableName.SelectedIndex = -1                         '子テーブル１のテーブルインデックス
@@ -86,6 +87,9 @@ Partial Class FRegist
             AttachSaveField3.SelectedIndex = -1                     '添付ファイル保存フィールド３
             AttachSaveField4.SelectedIndex = -1                     '添付ファイル保存フィールド４
             AttachSaveField5.SelectedIndex = -1                     '添付ファイル保存フィールド5
+            SendErrorMail.CheckState = CheckState.Unchecked          'エラーメール送信
+            FromAddress.Text = "" : ToAddress.Text = "" : SMTPServer.Text = "" : SMTPPort.Text = ""
+            SMTPAuth.CheckState = CheckState.Unchecked : SMTPAccount.Text = "" : SMTPPasswd.Text = ""
         Catch ex As Exception
         End Try
     End Sub

@@ -7,7 +7,7 @@ Module SubTable2
 
         Dim i1, i2, i4 As Integer
         Dim tmp1 As Short
-        Dim SubTmpMessage As String = ""
+        Dim SubTmpMessage As String = vbCrLf   ' as SubTable1 ends the text
         Dim MailBuf As String = ""
         Dim addResult, addCount As Integer
         Try
@@ -919,7 +919,7 @@ getSubExcelFieldName2Exit:
                                     isReadOnly = True
                                 End Try
 
-                            Case 13
+                            Case 13, 22, 18 ' 22, 18: ODBC VarChar, Text
 
                                 Try
                                     If subfieldData2(tmpI1).IndexOf(ControlChars.Lf) = 0 Then

@@ -144,12 +144,12 @@ Public Class RuleTests
     ' job opens the editor (FRegist's default instance); fill works on it and returns the button
     ' to press (OK, or キャンセル). An OK that a check stops is followed by キャンセル. Returns the
     ' message boxes' texts.
-    Private Shared Function Edit(job As Action, fill As Func(Of FRegist, Button), Optional answer As DialogResult = DialogResult.OK) As List(Of String)
+    Private Shared Function Edit(job As Action, fill As Func(Of FRegist, Button)) As List(Of String)
         OnShown(Of FRegist)(Sub(f)
                                 Press(f, f.SSTab1.TabPages(0), fill(f))
                                 If f.Visible Then Press(f, f.SSTab1.TabPages(0), f.CancelButton_Renamed)
                             End Sub)
-        Return Answering(job, answer)
+        Return Answering(job)
     End Function
 
     ' Presses a button of the editor on its tab page (a button on a hidden page can't be pressed).
@@ -166,7 +166,8 @@ Public Class RuleTests
         Return box.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray()
     End Function
 
-    ' A mode 1 POP3 rule into table orders of the Access target, as a user fills it in.
+    ' A mode 1 POP3 rule into table orders of the Access target, as a user fills it in. (The sub
+    ' table boxes are ticked through CheckState: Mono's Checked raises no CheckStateChanged.)
     Private Sub Fill(f As FRegist, name As String)
         f.SettingName.Text = name
         f.subject.Text = name

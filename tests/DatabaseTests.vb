@@ -1,6 +1,3 @@
-Imports System.Data.Odbc
-Imports Mono.Data.Sqlite
-
 ' Issue 5: receive from a folder of .eml files (ReceiveMethod 1, ConvertMail), and into the other
 ' database kinds FRegist offers: MySQL (DSN garteren_mysql, MariaDB) and PostgreSQL (DSN
 ' garteren_pg) through ODBC, Excel, SQL Server and Oracle through the OleDb stand-in's files.
@@ -23,67 +20,6 @@ Public Class DatabaseTests
         autoConnectMode = 0
         Main().Timer1.Enabled = False
     End Sub
-
-    ' The main window (default instance) as the start makes it: licence accepted, the trial
-    ' dialog closed.
-    Private Shared Function Main() As F_Calvibex
-        Dim form As F_Calvibex = Nothing
-        ClassRegistry.setLicensingValue()
-        Dim data As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Pelvolor/GarteRen")
-        Directory.CreateDirectory(data)
-        For Each name As String In {"bppRule.nbs", "bppLog.nbs", "bpReg.nbs"}
-            If Not File.Exists(Path.Combine(data, name)) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(data, name))
-        Next
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                        If TypeOf f Is DialogTrial Then f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
-        Answering(Sub() form = GarteRen.My.MyProject.Forms.F_Calvibex)
-        closer.Stop()
-        Return form
-    End Function
-
-    Private Shared Function Sql(file As String, text As String, ParamArray values() As Object) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using c As New SqliteConnection("Data Source=" & file)
-            c.Open()
-            Using cmd As New SqliteCommand(text, c)
-                For Each v As Object In values
-                    cmd.Parameters.Add(New SqliteParameter With {.Value = v})
-                Next
-                Using r As SqliteDataReader = cmd.ExecuteReader()
-                    While r.Read()
-                        Dim row(r.FieldCount - 1) As Object
-                        r.GetValues(row)
-                        rows.Add(row)
-                    End While
-                End Using
-            End Using
-        End Using
-        Return rows
-    End Function
-
-    ' Statements separated by ";" on an ODBC DSN; the rows of the last one.
-    Private Shared Function Odbc(dsn As String, text As String) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using c As New OdbcConnection(dsn)
-            c.Open()
-            For Each s As String In text.Split(";"c)
-                Using cmd As New OdbcCommand(s, c), r As OdbcDataReader = cmd.ExecuteReader()
-                    rows.Clear()
-                    While r.Read()
-                        Dim row(r.FieldCount - 1) As Object
-                        r.GetValues(row)
-                        rows.Add(row)
-                    End While
-                End Using
-            Next
-        End Using
-        Return rows
-    End Function
 
     ' A ConnectRule row as FRegist saves it: a folder rule of mode 1 into table "orders" of the
     ' Access target, changed by "Column=value" pairs.
@@ -110,11 +46,6 @@ Public Class DatabaseTests
             "Content-Type: text/plain; charset=utf-8" & vbCrLf & "Content-Transfer-Encoding: 8bit" & vbCrLf & vbCrLf &
             body.Replace(vbLf, vbCrLf) & vbCrLf, New Text.UTF8Encoding(False))
         Return name
-    End Function
-
-    ' 接続 -> 受信処理開始; the message boxes' texts.
-    Private Shared Function Receive() As List(Of String)
-        Return Answering(Sub() Main().mnuMailGet_Click(Main().mnuMailGet, EventArgs.Empty))
     End Function
 
     Private Function Results() As IEnumerable(Of String)

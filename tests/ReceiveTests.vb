@@ -1,5 +1,3 @@
-Imports Mono.Data.Sqlite
-
 ' Issue 4: receive by POP3 into an Access database (a SQLite file through the OleDb stand-in),
 ' through the main window's handlers as the program joins them, against dovecot on loopback
 ' (user "receive", password "secret") and the SMTP sink on port 2525.
@@ -31,49 +29,6 @@ Public Class ReceiveTests
         autoConnectMode = 0
         Main().Timer1.Enabled = False
     End Sub
-
-    ' The main window (default instance) as the start makes it: licence accepted, the trial
-    ' dialog and any message box closed.
-    Private Shared Function Main() As F_Calvibex
-        Dim form As F_Calvibex = Nothing
-        ClassRegistry.setLicensingValue()
-        ' The start copies the system files from beside the program, which is not the test host.
-        Dim data As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Pelvolor/GarteRen")
-        Directory.CreateDirectory(data)
-        For Each name As String In {"bppRule.nbs", "bppLog.nbs", "bpReg.nbs"}
-            If Not File.Exists(Path.Combine(data, name)) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(data, name))
-        Next
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                        If TypeOf f Is DialogTrial Then f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
-        Answering(Sub() form = GarteRen.My.MyProject.Forms.F_Calvibex)
-        closer.Stop()
-        Return form
-    End Function
-
-    Private Shared Function Sql(file As String, text As String, ParamArray values() As Object) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using c As New SqliteConnection("Data Source=" & file)
-            c.Open()
-            Using cmd As New SqliteCommand(text, c)
-                For Each v As Object In values
-                    cmd.Parameters.Add(New SqliteParameter With {.Value = v})
-                Next
-                Using r As SqliteDataReader = cmd.ExecuteReader()
-                    While r.Read()
-                        Dim row(r.FieldCount - 1) As Object
-                        r.GetValues(row)
-                        rows.Add(row)
-                    End While
-                End Using
-            End Using
-        End Using
-        Return rows
-    End Function
 
     ' A ConnectRule row as FRegist saves it: a POP3 rule of mode 1 into table "orders" of the
     ' target file, changed by "Column=value" pairs.
@@ -116,11 +71,6 @@ Public Class ReceiveTests
         Dim name As String = Path.Combine(Box, "Maildir", "new", DateTime.UtcNow.Ticks & "." & mailNo.ToString("D6") & ".rcv")
         File.WriteAllBytes(name, Raw.GetBytes(head))
     End Sub
-
-    ' 接続 -> 受信処理開始 (the toolbar's button calls the same handler); the message boxes' texts.
-    Private Shared Function Receive() As List(Of String)
-        Return Answering(Sub() Main().mnuMailGet_Click(Main().mnuMailGet, EventArgs.Empty))
-    End Function
 
     Private Function Rows(table As String, Optional columns As String = "*") As List(Of Object())
         Return Sql(target, "SELECT " & columns & " FROM " & table)

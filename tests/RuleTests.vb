@@ -1,4 +1,3 @@
-Imports System.Data.Odbc
 Imports Mono.Data.Sqlite
 
 ' Issue 3: the rule list (ConnectList, 設定 -> 受信メール設定) and the rule editor (FRegist) as the
@@ -14,7 +13,8 @@ Public Class RuleTests
     Private ReadOnly book As String
 
     Public Sub New()
-        Main()
+        ' FRegist's OK refreshes the main window's list.
+        Main().Timer1.Enabled = False
         dir = NewProfile()
         target = Path.Combine(dir, "target.mdb")
         book = Path.Combine(dir, "book.xls")
@@ -26,52 +26,6 @@ Public Class RuleTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         GarteRen.My.MyProject.Forms.ConnectList.Close()
-    End Sub
-
-    ' The main window (default instance) as the start makes it; FRegist's OK refreshes its list.
-    Private Shared Sub Main()
-        ClassRegistry.setLicensingValue()
-        Dim data As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "Pelvolor/GarteRen")
-        Directory.CreateDirectory(data)
-        For Each name As String In {"bppRule.nbs", "bppLog.nbs", "bpReg.nbs"}
-            If Not File.Exists(Path.Combine(data, name)) Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(data, name))
-        Next
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.OfType(Of DialogTrial)().ToList()
-                                        f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
-        Answering(Sub() GarteRen.My.MyProject.Forms.F_Calvibex.Timer1.Enabled = False)
-        closer.Stop()
-    End Sub
-
-    Private Shared Function Sql(file As String, text As String, ParamArray values() As Object) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using c As New SqliteConnection("Data Source=" & file)
-            c.Open()
-            Using cmd As New SqliteCommand(text, c)
-                For Each v As Object In values
-                    cmd.Parameters.Add(New SqliteParameter With {.Value = v})
-                Next
-                Using r As SqliteDataReader = cmd.ExecuteReader()
-                    While r.Read()
-                        Dim row(r.FieldCount - 1) As Object
-                        r.GetValues(row)
-                        rows.Add(row)
-                    End While
-                End Using
-            End Using
-        End Using
-        Return rows
-    End Function
-
-    Private Shared Sub Odbc(dsn As String, text As String)
-        Using c As New OdbcConnection("DSN=" & dsn)
-            c.Open()
-            Call New OdbcCommand(text, c).ExecuteNonQuery()
-        End Using
     End Sub
 
     ' A ConnectRule row as FRegist saves it (every column filled): a POP3 rule of mode 1 into
@@ -360,7 +314,7 @@ Public Class RuleTests
     ' an auto-increment column is warned of, and the rule saved all the same.
     <Fact>
     Public Sub OkChecksTheTargetTableForItsDatabase()
-        Odbc("garteren_mysql", "CREATE TABLE IF NOT EXISTS rules_noai (name VARCHAR(50))")
+        Odbc("DSN=garteren_mysql", "CREATE TABLE IF NOT EXISTS rules_noai (name VARCHAR(50))")
         Dim l = List()
         Assert.Empty(Edit(Sub() l.NewRuleButton.PerformClick(), Function(f)
                                                                      Fill(f, "access")
@@ -385,8 +339,8 @@ Public Class RuleTests
     ' PostgreSQL DSNs), the field lists of the chosen tables, and the link lists of the sub tables.
     <Fact>
     Public Sub TableAndFieldListsComeFromTheTarget()
-        Odbc("garteren_mysql", "CREATE TABLE IF NOT EXISTS rules_noai (name VARCHAR(50))")
-        Odbc("garteren_pg", "CREATE TABLE IF NOT EXISTS rules_reply (id SERIAL PRIMARY KEY, email VARCHAR(100), mark VARCHAR(10))")
+        Odbc("DSN=garteren_mysql", "CREATE TABLE IF NOT EXISTS rules_noai (name VARCHAR(50))")
+        Odbc("DSN=garteren_pg", "CREATE TABLE IF NOT EXISTS rules_reply (id SERIAL PRIMARY KEY, email VARCHAR(100), mark VARCHAR(10))")
         Dim seen As New List(Of String())
         Dim l = List()
         Edit(Sub() l.NewRuleButton.PerformClick(),

@@ -1,5 +1,4 @@
 Imports Microsoft.Win32
-Imports Mono.Data.Sqlite
 
 ' Issue 8: settings, registration, licence and trial dialogs, version, links and exit, through the
 ' forms' own handlers (their buttons pressed on the shown form) and the main window's start.
@@ -76,24 +75,8 @@ Public Class SettingsTests
 
     ' The given column of each row of a query.
     Private Shared Function Rows(file As String, query As String, Optional column As Integer = 0) As List(Of String)
-        Dim names As New List(Of String)
-        Using cn As New SqliteConnection("Data Source=" & file)
-            cn.Open()
-            Using rd = New SqliteCommand(query, cn).ExecuteReader()
-                While rd.Read() : names.Add(rd(column).ToString()) : End While
-            End Using
-        End Using
-        Return names
+        Return Sql(file, query).Select(Function(r) r(column).ToString()).ToList()
     End Function
-
-    Private Shared Sub Sql(file As String, text As String, ParamArray values() As Object)
-        Using cn As New SqliteConnection("Data Source=" & file)
-            cn.Open()
-            Dim cmd As New SqliteCommand(text, cn)
-            For Each v In values : cmd.Parameters.Add(New SqliteParameter With {.Value = v}) : Next
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
 
     <Fact>
     Public Sub SystemFileChoiceIsSavedForTheNextStartAndTheSharedFolderGetsTheFiles()

@@ -1,6 +1,4 @@
-Imports System.Data.Odbc
 Imports System.Reflection
-Imports Mono.Data.Sqlite
 
 ' Issue 7: the viewers. ファイル -> データベース出力閲覧 (FLookDbMnu and the FLookDb, FDupliData and
 ' FTrueData it opens modally) over an Access and an Excel target (SQLite files through the OleDb
@@ -43,43 +41,6 @@ Public Class ViewerTests
     Public Sub Dispose() Implements IDisposable.Dispose
         GarteRen.My.MyProject.Forms.FLookDbMnu = Nothing
     End Sub
-
-    Private Shared Function Sql(file As String, text As String, ParamArray values() As Object) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using c As New SqliteConnection("Data Source=" & file), cmd As New SqliteCommand(text, c)
-            c.Open()
-            For Each v As Object In values
-                cmd.Parameters.Add(New SqliteParameter With {.Value = v})
-            Next
-            Using r As SqliteDataReader = cmd.ExecuteReader()
-                While r.Read()
-                    Dim row(r.FieldCount - 1) As Object
-                    r.GetValues(row)
-                    rows.Add(row)
-                End While
-            End Using
-        End Using
-        Return rows
-    End Function
-
-    ' Statements separated by ";" on an ODBC DSN; the rows of the last one.
-    Private Shared Function Odbc(dsn As String, text As String) As List(Of Object())
-        Dim rows As New List(Of Object())
-        Using c As New OdbcConnection(dsn)
-            c.Open()
-            For Each s As String In text.Split(";"c)
-                rows.Clear()
-                Using cmd As New OdbcCommand(s, c), r As OdbcDataReader = cmd.ExecuteReader()
-                    While r.Read()
-                        Dim row(r.FieldCount - 1) As Object
-                        r.GetValues(row)
-                        rows.Add(row)
-                    End While
-                End Using
-            Next
-        End Using
-        Return rows
-    End Function
 
     ' FLookDbMnu shown, with a rule, its table and a field chosen as a user chooses them.
     Private Shared Function Menu(setting As String, table As String, field As String) As FLookDbMnu

@@ -1025,7 +1025,7 @@ Err_Renamed:
         strm = Nothing
 
         'コード推測してから、ReadTextメソッドで変換
-        m.BodyPart.Charset = "UTF-8"
+        m.BodyPart.Charset = System.Text.Encoding.GetEncoding(getCodePage(strCharset)).WebName
         Dim mStream = m.GetDecodedContentStream()
         Dim ss As String = mStream.ReadText(1)
         If ss = ChrW(&HFEFF) Then
@@ -1041,8 +1041,8 @@ Err_Renamed:
             Exit Function
         End If
 
-        ' For other charsets the UTF-8 result is converted to the target encoding and decoded with
-        ' it. Characters the target cannot hold come back replaced.
+        ' For other charsets the result is converted to the target encoding and decoded with it.
+        ' Characters the target cannot hold come back replaced.
         Dim UTF8Encoding As Encoding = System.Text.Encoding.UTF8
         ' getCodePage gives 0 for an unknown name, and GetEncoding(0) is the system default ANSI
         ' encoding.

@@ -208,15 +208,15 @@ Partial Module Module_Main
                 F_Calvibex.ProgressBar1.Value = CInt((cnt + 1) / MailListNum * 100)
                 F_Calvibex.lblState.Text = "メール受信処理中  " & cnt + 1 & "/" & MailListNum
                 ' The file is first read as UTF-8 only to find the charset. When that charset is
-                ' cp932, shift_jis or empty, the file is read again with the system default
-                ' encoding and that text replaces the first.
+                ' cp932, shift_jis or empty, the file is read again as code page 932 and that
+                ' text replaces the first.
                 Dim vread As New StreamReader(arrayFiles(cnt), System.Text.Encoding.UTF8)
                 SourceMailString = vread.ReadToEnd()
 
                 Dim charSet As String = CheckCharset(SourceMailString)
                 charSet = charSet.ToLower
                 If charSet = "cp932" Or charSet = "shift_jis" Or charSet = "" Then
-                    stm = New StreamReader(arrayFiles(cnt), System.Text.Encoding.Default)
+                    stm = New StreamReader(arrayFiles(cnt), System.Text.Encoding.GetEncoding(932))
                     SourceMailString = stm.ReadToEnd()
                     stm.Close()
                 End If

@@ -209,8 +209,10 @@ Partial Module Module_Main
                             strLast = Mid(charStr, InStr(charStr, vbCrLf & vbCrLf) + 4)
                             Dim strData() As Byte
                             strData = Convert.FromBase64String(strLast)
-                            ' The body is read as UTF-8 whatever strCharset says.
-                            PartDecode = System.Text.Encoding.UTF8.GetString(strData)
+                            ' The body is read as UTF-8 whatever strCharset says. It follows an empty
+                            ' header: AsciiMailSplit splits at the blank line, and would decode the
+                            ' text again under the part's own header.
+                            PartDecode = vbCrLf & vbCrLf & System.Text.Encoding.UTF8.GetString(strData)
                         Else
                             PartDecode = charStr
                         End If
@@ -226,7 +228,7 @@ Partial Module Module_Main
                         Dim strData() As Byte
                         strData = Convert.FromBase64String(strLast)
                         ' A base64 HTML body is returned without passing through UntaggedText.
-                        PartDecode = System.Text.Encoding.UTF8.GetString(strData)
+                        PartDecode = vbCrLf & vbCrLf & System.Text.Encoding.UTF8.GetString(strData)
                     Else
                         ' HTMLメールの中身を消去する場合
                         PartDecode = UntaggedText(charStr)

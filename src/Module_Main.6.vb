@@ -782,7 +782,6 @@ Partial Module Module_Main
 									tcpclnt.Close()
 								End If
 							Case 1
-								TmpMessage = ""
 
 								If SkipFlag = 1 Then
 									' DELE only marks the message. A POP3 server removes marked
@@ -804,7 +803,6 @@ Partial Module Module_Main
 										ReceiveData()
 										tcpclnt.Close()
 									End If
-									TmpMessage = ""
 								End If
 
 								If lngMailNo = lngMailAllCount Then
@@ -1422,7 +1420,6 @@ pass_flg:
 									tcpclnt.Close()
 								End If
 							Case 1
-								TmpMessage = ""
 
 								If SkipFlag = 1 Then
 									sendBytes = System.Text.Encoding.UTF8.GetBytes("DELE " + lngMailNo.ToString + vbCrLf)
@@ -1441,7 +1438,6 @@ pass_flg:
 									End If
 									DelCnt = DelCnt + 1
 
-									TmpMessage = ""
 								End If
 
 								If lngMailNo = lngMailAllCount Then

@@ -614,6 +614,7 @@ Line_Error:
 
         If Err.Number > 0 Then
             getExcelFieldName = 0 - Err.Number
+            FileClose(1)
         End If
 
         On Error GoTo 0

@@ -37,14 +37,14 @@ Public Class DatabaseTests
         Return CStr(r("SettingName"))
     End Function
 
-    ' A UTF-8 .eml file in the rule's folder; its body lines joined with CRLF.
-    Private Function Eml(body As String, Optional from As String = "Taro <taro@example.jp>", Optional folder As String = Nothing) As String
+    ' A .eml file (UTF-8 or the charset given, 8bit) in the rule's folder; its body lines joined with CRLF.
+    Private Function Eml(body As String, Optional from As String = "Taro <taro@example.jp>", Optional folder As String = Nothing, Optional charset As String = "utf-8") As String
         mailNo += 1
         Dim name As String = Path.Combine(If(folder, box), "m" & mailNo & ".eml")
         File.WriteAllText(name, "From: " & from & vbCrLf & "To: shop@example.jp" & vbCrLf & "Subject: mail " & mailNo & vbCrLf &
             "Date: Mon, 01 Jun 2026 10:00:00 +0900" & vbCrLf & "Message-ID: <m" & mailNo & "." & Guid.NewGuid().ToString("N") & "@example.jp>" & vbCrLf &
-            "Content-Type: text/plain; charset=utf-8" & vbCrLf & "Content-Transfer-Encoding: 8bit" & vbCrLf & vbCrLf &
-            body.Replace(vbLf, vbCrLf) & vbCrLf, New Text.UTF8Encoding(False))
+            "Content-Type: text/plain; charset=" & charset & vbCrLf & "Content-Transfer-Encoding: 8bit" & vbCrLf & vbCrLf &
+            body.Replace(vbLf, vbCrLf) & vbCrLf, If(charset = "utf-8", New Text.UTF8Encoding(False), Text.Encoding.GetEncoding(charset)))
         Return name
     End Function
 
@@ -53,13 +53,14 @@ Public Class DatabaseTests
     End Function
 
     ' New mail only: a second run over the same files takes none (Message-ID); delete: the
-    ' processed .eml files go, other files stay; each mail has its receive log row.
+    ' processed .eml files go, other files stay; each mail has its receive log row. One file is
+    ' Shift_JIS.
     <Fact>
     Public Sub FolderOfEmlFilesNewOnlyThenDeleted()
         Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, name TEXT(50), qty LONG)")
         Dim ruleName As String = Rule("NewMsgOnly=1")
         Dim a As String = Eml("name:山田" & vbLf & "qty:3")
-        Dim b As String = Eml("name:鈴木" & vbLf & "qty:5")
+        Dim b As String = Eml("name:鈴木" & vbLf & "qty:5", charset:="shift_jis")
         File.WriteAllText(Path.Combine(box, "note.txt"), "not a mail")
         Receive()
         Receive()

@@ -100,10 +100,11 @@ Public Class ReceiveTests
         Put("氏名:ユーティーエフ 太郎", "UTF-8", "8bit")
         Put("氏名:ベース64 太郎", "UTF-8", "base64")
         Put("氏名:キューピー 太郎", "UTF-8", "quoted-printable")
+        Put("氏名:キューピー 次郎", "Shift_JIS", "quoted-printable")
         Put("--b1" & vbCrLf & "Content-Type: text/plain; charset=ISO-2022-JP" & vbCrLf & vbCrLf & Raw.GetString(Jis.GetBytes("氏名:マルチ 太郎")) & vbCrLf &
             "--b1" & vbCrLf & "Content-Type: text/html; charset=UTF-8" & vbCrLf & vbCrLf & "<p>x</p>" & vbCrLf & "--b1--" & vbCrLf, contentType:="multipart/alternative; boundary=""b1""")
         Receive()
-        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "マルチ 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.All(Rows("orders", "Subject, [From]"), Sub(r) Assert.Equal("注文です|山田<yamada@example.jp>", String.Join("|", r)))
     End Sub
 
@@ -112,7 +113,13 @@ Public Class ReceiveTests
         Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255), 電話 TEXT(255), Subject TEXT(255))")
         Sql(target, "CREATE TABLE orders2 (ID INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255), 電話 TEXT(255), Subject TEXT(255))")
         ' Without TeigiOption the definition file names the header label too; with it, header
-        ' lines go to the columns of their own names.
+        ' lines go to the columns of their own names. A malformed file (an odd number of values)
+        ' stops a receive before them and leaves the next file readable.
+        File.WriteAllText(Path.Combine(dir, "odd.csv"), """お名前："",""氏名"",""電話番号：""" & vbCrLf, Utf8)
+        Dim odd As Integer = Rule("TableMode=2", "ExcelFileName=" & Path.Combine(dir, "odd.csv"))
+        Receive()
+        Assert.Equal("定義ファイルを確認してください。", Sql(eventLogFileName, "SELECT Result FROM eventLog").Last()(0))
+        Sql(defNbitFile, "UPDATE ConnectRule SET Validity=0 WHERE ID=?", odd)
         File.WriteAllText(Path.Combine(dir, "def.csv"), """Subject:"",""Subject""" & vbCrLf & """お名前："",""氏名""" & vbCrLf & """電話番号："",""電話""" & vbCrLf, Utf8)
         File.WriteAllText(Path.Combine(dir, "def2.csv"), """お名前："",""氏名""" & vbCrLf & """電話番号："",""電話""" & vbCrLf, Utf8)
         Rule("TableMode=2", "ExcelFileName=" & Path.Combine(dir, "def.csv"))
@@ -184,23 +191,28 @@ Public Class ReceiveTests
         Rule("AttachFolder=" & folder, "AttachField1=Att1", "AttachField2=Att2", "AttachField3=Att3")
         Dim qp As String = String.Concat(Utf8.GetBytes("メモです").Select(Function(b) "=" & b.ToString("X2")))
         Dim jname As String = "=?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("写真.png")) & "?="
-        Put("--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & vbCrLf & Raw.GetString(Utf8.GetBytes("氏名:添付 太郎")) & vbCrLf &
-            "--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf &
-            "Content-Disposition: attachment; filename=""memo.txt""" & vbCrLf & vbCrLf & qp & vbCrLf &
-            "--b2" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
-            "Content-Disposition: attachment; filename=""list.csv""" & vbCrLf & vbCrLf & Convert.ToBase64String(Sjis.GetBytes("品名,数量")) & vbCrLf &
-            "--b2" & vbCrLf & "Content-Type: image/png; name=""" & jname & """" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
-            "Content-Disposition: attachment; filename=""" & jname & """" & vbCrLf & vbCrLf & Convert.ToBase64String({1, 2, 3}) & vbCrLf & "--b2--" & vbCrLf,
-            contentType:="multipart/mixed; boundary=""b2""")
+        ' The text part 8bit, then base64.
+        For Each text As String In {vbCrLf & Raw.GetString(Utf8.GetBytes("氏名:添付 太郎")), "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("氏名:添付 太郎"))}
+            Put("--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & text & vbCrLf &
+                "--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf &
+                "Content-Disposition: attachment; filename=""memo.txt""" & vbCrLf & vbCrLf & qp & vbCrLf &
+                "--b2" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
+                "Content-Disposition: attachment; filename=""list.csv""" & vbCrLf & vbCrLf & Convert.ToBase64String(Sjis.GetBytes("品名,数量")) & vbCrLf &
+                "--b2" & vbCrLf & "Content-Type: image/png; name=""" & jname & """" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
+                "Content-Disposition: attachment; filename=""" & jname & """" & vbCrLf & vbCrLf & Convert.ToBase64String({1, 2, 3}) & vbCrLf & "--b2--" & vbCrLf,
+                contentType:="multipart/mixed; boundary=""b2""")
+        Next
         Receive()
-        Dim r = Rows("orders", "氏名, Att1, Att2, Att3").Single()
-        Assert.Equal("添付 太郎", r(0))
-        Assert.EndsWith("_memo.txt", CStr(r(1)))
-        Assert.EndsWith("_写真.png", CStr(r(3)))
-        ' Text attachments are saved in Shift_JIS.
-        Assert.Equal("メモです", Sjis.GetString(File.ReadAllBytes(CStr(r(1)))).Trim())
-        Assert.Equal("品名,数量", Sjis.GetString(File.ReadAllBytes(CStr(r(2)))))
-        Assert.Equal({1, 2, 3}, File.ReadAllBytes(CStr(r(3))).Select(Function(b) CInt(b)))
+        Assert.Equal(2, Rows("orders").Count)
+        For Each r In Rows("orders", "氏名, Att1, Att2, Att3")
+            Assert.Equal("添付 太郎", r(0))
+            Assert.EndsWith("_memo.txt", CStr(r(1)))
+            Assert.EndsWith("_写真.png", CStr(r(3)))
+            ' Text attachments are saved in Shift_JIS.
+            Assert.Equal("メモです", Sjis.GetString(File.ReadAllBytes(CStr(r(1)))).Trim())
+            Assert.Equal("品名,数量", Sjis.GetString(File.ReadAllBytes(CStr(r(2)))))
+            Assert.Equal({1, 2, 3}, File.ReadAllBytes(CStr(r(3))).Select(Function(b) CInt(b)))
+        Next
     End Sub
 
     <Fact>
@@ -213,6 +225,7 @@ Public Class ReceiveTests
         Assert.Equal(2, Rows("orders").Count)
         Assert.Empty(Directory.GetFiles(Path.Combine(Box, "Maildir", "new")).Concat(Directory.GetFiles(Path.Combine(Box, "Maildir", "cur"))))
         Assert.Equal("2通正常処理。2通削除。", Sql(eventLogFileName, "SELECT Result FROM eventLog").Last()(0))
+        Assert.Equal(2, Sql(eventLogFileName, "SELECT * FROM receiveLog").Count)
     End Sub
 
     <Fact>
@@ -241,6 +254,7 @@ Public Class ReceiveTests
         Receive()
         Assert.Equal({"エスエスエル 一", "エスエスエル 二", "エスエスエル 三"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.Equal("3通正常処理。3通削除。", Sql(eventLogFileName, "SELECT Result FROM eventLog").Last()(0))
+        Assert.Equal(3, Sql(eventLogFileName, "SELECT * FROM receiveLog").Count)
     End Sub
 
     <Fact>

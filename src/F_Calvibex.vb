@@ -506,11 +506,13 @@ Partial Class F_Calvibex
     ' エラーログ閲覧
     Public Sub mnuErrLog_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuErrLog.Click
         FErrorLog.ShowDialog()
+        FErrorLog.Dispose()
     End Sub
 
     ' イベントログ閲覧
     Public Sub mnuEventLog_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuEventLog.Click
         FLogData.ShowDialog()
+        FLogData.Dispose()
     End Sub
 
     ' 終了

@@ -54,6 +54,10 @@ Public Class ViewerTests
 
     ' Presses button (which shows a T modally), runs inside on the shown T, then closes it.
     Private Shared Sub Modal(Of T As Form)(button As Button, inside As Action(Of T))
+        Modal(Of T)(AddressOf button.PerformClick, inside)
+    End Sub
+
+    Private Shared Sub Modal(Of T As Form)(open As Action, inside As Action(Of T))
         Dim failure As Exception = Nothing
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
@@ -68,7 +72,7 @@ Public Class ViewerTests
                                    f.Close()
                                End Sub
         timer.Start()
-        button.PerformClick()
+        open()
         timer.Stop()
         If failure IsNot Nothing Then Throw New Exception("in " & GetType(T).Name, failure)
     End Sub
@@ -278,6 +282,16 @@ Public Class ViewerTests
             Assert.Equal({"受信メールログを全て削除しますがよろしいですか？", "受信メールログを全て削除しました。"}, Answering(Sub() f.mnuAllDel.PerformClick()))
         End Using
         Assert.Empty(Sql(logFileName, "SELECT MailNo FROM receiveLog"))
+    End Sub
+
+    <Fact>
+    Public Sub EventAndErrorLogsShowTheirRowsEachTimeTheMainMenuOpensThem()
+        Dim main As F_Calvibex = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(F_Calvibex))
+        GC.SuppressFinalize(main)
+        For i As Integer = 1 To 3
+            Modal(Of FLogData)(Sub() main.mnuEventLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"2件のメールを取り込みました。", "受信処理を開始しました。"}, Column(f.DataGridView1, "Result")))
+            Modal(Of FErrorLog)(Sub() main.mnuErrLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"問合せ", "古い注文"}, Column(f.DataGridView1, "Subject")))
+        Next
     End Sub
 
     <Fact>

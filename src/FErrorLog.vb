@@ -285,9 +285,8 @@ Friend Class FErrorLog
                              "Excelで開く場合は、事前にテキストエディタで開き「ID」をダブルコーテーションで囲むか別名にしてください。",
                              "CSV出力に際しての注意事項", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
-            ' The grid is bound to this same table, so clearing and refilling it also redraws the
-            ' grid, now without the date ordering.
-            Me.dtSetLog.Clear()
+            ' A new data set for the export: Mono's grid shows no rows once its bound table is refilled.
+            Me.dtSetLog = New DataSet("ErrorLog")
             ' Fill opens and closes the closed connection by itself.
             DataAdapter = New OleDbDataAdapter("SELECT * FROM errorlog", Cn)
             DataAdapter.Fill(dtSetLog, "ErrorLog")

@@ -7,8 +7,8 @@ Friend Class FLogData
         Me.Close()
     End Sub
     ''' <summary>
-    ''' Both Load and the CSV export fill this data set, and the grid is bound to its EventLog
-    ''' table, so an export also changes what the grid shows.
+    ''' Load fills this data set and binds the grid to its EventLog table; the CSV export fills a
+    ''' new one, so the grid keeps its rows.
     ''' </summary>
     Dim dtSetLog As New DataSet("EventLog")
 
@@ -173,8 +173,8 @@ Friend Class FLogData
                 "Excelで開く場合は、事前にテキストエディタで開き「ID」をダブルコーテーションで囲むか別名にしてください。" _
                 , "CSV出力に際しての注意事項", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
-            ' Clears the table so that the export holds each row only once.
-            dtSetLog.Clear()
+            ' A new data set for the export: Mono's grid shows no rows once its bound table is refilled.
+            dtSetLog = New DataSet("EventLog")
             Dim oleDbDtaAdaptr As OleDbDataAdapter = New OleDbDataAdapter("SELECT * FROM eventlog", con)
 
             oleDbDtaAdaptr.Fill(dtSetLog, "EventLog")

@@ -1,7 +1,6 @@
 Public Class FReceiveLog
     ''' <summary>
-    ''' This one data set is shared by the grid and the CSV export, and both use the table name
-    ''' "RLog".
+    ''' Load binds the grid to this data set's "RLog" table; the CSV export fills a new one.
     ''' </summary>
     Dim dtSetR As New DataSet("RLog")
 
@@ -17,9 +16,8 @@ Public Class FReceiveLog
             Dim daRealAPI As OleDb.OleDbDataAdapter
             Dim destString As String
             '履歴データを引き抜き
-            dtSetR.Clear()
-            ' This refills the same table the grid is bound to. After an export, the grid shows
-            ' the rows of this query, which has no ORDER BY.
+            ' A new data set for the export: Mono's grid shows no rows once its bound table is refilled.
+            dtSetR = New DataSet("RLog")
             daRealAPI = New OleDb.OleDbDataAdapter("SELECT * FROM receiveLog", cnRL)
             daRealAPI.Fill(dtSetR, "RLog")
 

@@ -302,12 +302,17 @@ Public Class ViewerTests
         For Each e In exports
             Using f As Form = e.Item1
                 f.Show()
+                ' The grid keeps its rows after the export (Mono's grid showed none).
+                Dim grid As DataGridView = f.Controls.Find("DataGridView1", False).Single()
+                Dim shown As String() = Column(grid, grid.Columns(0).Name)
                 Dim item As ToolStripItem = CType(f.GetType().GetProperty(e.Item2, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(f), ToolStripItem)
                 Dim file As String = Path.Combine(dir, e.Item3)
                 Assert.EndsWith("のエクスポートが終了しました。", Answering(Sub() Saving(file, Sub() item.PerformClick())).Last())
                 Dim lines As String() = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding("shift_jis"))
                 Assert.StartsWith(e.Item4, lines(0))
                 Assert.Contains(lines, Function(l) l.Contains("古い注文") Or l.Contains("受信処理を開始しました。"))
+                Assert.Equal(shown, Column(grid, grid.Columns(0).Name))
+                Assert.NotEmpty(shown)
             End Using
         Next
     End Sub

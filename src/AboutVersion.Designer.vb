@@ -101,7 +101,7 @@ Partial Class AboutVersion
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.OK_Button
-        Me.ClientSize = New System.Drawing.Size(424, 210)
+        Me.ClientSize = New System.Drawing.Size(450, 210)
         Me.Controls.Add(Me.OK_Button)
         Me.Controls.Add(Me.GroupLabel)
         Me.Controls.Add(Me.UserLabel)

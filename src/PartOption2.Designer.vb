@@ -49,6 +49,7 @@ Partial Class PartOption2
 		'
 		'Label4
 		'
+		Me.Label4.AutoSize = True
 		Me.Label4.Location = New System.Drawing.Point(19, 15)
 		Me.Label4.Name = "Label4"
 		Me.Label4.Size = New System.Drawing.Size(452, 21)
@@ -57,6 +58,7 @@ Partial Class PartOption2
 		'
 		'Label1
 		'
+		Me.Label1.AutoSize = True
 		Me.Label1.Location = New System.Drawing.Point(19, 48)
 		Me.Label1.Name = "Label1"
 		Me.Label1.Size = New System.Drawing.Size(80, 21)
@@ -66,7 +68,7 @@ Partial Class PartOption2
 		'MdbFile
 		'
 		Me.MdbFile.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-		Me.MdbFile.Location = New System.Drawing.Point(105, 46)
+		Me.MdbFile.Location = New System.Drawing.Point(125, 46)
 		Me.MdbFile.Name = "MdbFile"
 		Me.MdbFile.Size = New System.Drawing.Size(366, 23)
 		Me.MdbFile.TabIndex = 2
@@ -82,13 +84,14 @@ Partial Class PartOption2
 		'MdbTable
 		'
 		Me.MdbTable.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
-		Me.MdbTable.Location = New System.Drawing.Point(105, 80)
+		Me.MdbTable.Location = New System.Drawing.Point(125, 80)
 		Me.MdbTable.Name = "MdbTable"
 		Me.MdbTable.Size = New System.Drawing.Size(220, 23)
 		Me.MdbTable.TabIndex = 4
 		'
 		'Label3
 		'
+		Me.Label3.AutoSize = True
 		Me.Label3.Location = New System.Drawing.Point(19, 117)
 		Me.Label3.Name = "Label3"
 		Me.Label3.Size = New System.Drawing.Size(80, 21)
@@ -97,14 +100,14 @@ Partial Class PartOption2
 		'
 		'DefFile
 		'
-		Me.DefFile.Location = New System.Drawing.Point(105, 114)
+		Me.DefFile.Location = New System.Drawing.Point(125, 114)
 		Me.DefFile.Name = "DefFile"
 		Me.DefFile.Size = New System.Drawing.Size(300, 23)
 		Me.DefFile.TabIndex = 6
 		'
 		'Refer_Button
 		'
-		Me.Refer_Button.Location = New System.Drawing.Point(411, 112)
+		Me.Refer_Button.Location = New System.Drawing.Point(431, 112)
 		Me.Refer_Button.Name = "Refer_Button"
 		Me.Refer_Button.Size = New System.Drawing.Size(60, 27)
 		Me.Refer_Button.TabIndex = 7
@@ -133,7 +136,7 @@ Partial Class PartOption2
 		'
 		Me.AutoScaleDimensions = New System.Drawing.SizeF(7!, 15!)
 		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-		Me.ClientSize = New System.Drawing.Size(490, 204)
+		Me.ClientSize = New System.Drawing.Size(530, 204)
 		Me.Controls.Add(Me.Label4)
 		Me.Controls.Add(Me.Label1)
 		Me.Controls.Add(Me.MdbFile)

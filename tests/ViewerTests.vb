@@ -54,6 +54,10 @@ Public Class ViewerTests
 
     ' Presses button (which shows a T modally), runs inside on the shown T, then closes it.
     Private Shared Sub Modal(Of T As Form)(button As Button, inside As Action(Of T))
+        Modal(Of T)(AddressOf button.PerformClick, inside)
+    End Sub
+
+    Private Shared Sub Modal(Of T As Form)(open As Action, inside As Action(Of T))
         Dim failure As Exception = Nothing
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
@@ -68,7 +72,7 @@ Public Class ViewerTests
                                    f.Close()
                                End Sub
         timer.Start()
-        button.PerformClick()
+        open()
         timer.Stop()
         If failure IsNot Nothing Then Throw New Exception("in " & GetType(T).Name, failure)
     End Sub
@@ -281,6 +285,16 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub EventAndErrorLogsShowTheirRowsEachTimeTheMainMenuOpensThem()
+        Dim main As F_Calvibex = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(F_Calvibex))
+        GC.SuppressFinalize(main)
+        For i As Integer = 1 To 3
+            Modal(Of FLogData)(Sub() main.mnuEventLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"2件のメールを取り込みました。", "受信処理を開始しました。"}, Column(f.DataGridView1, "Result")))
+            Modal(Of FErrorLog)(Sub() main.mnuErrLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"問合せ", "古い注文"}, Column(f.DataGridView1, "Subject")))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub LogCsvExportsWriteEachLog()
         Dim exports As (Form, String, String, String)() = {(New FLogData, "mnuCsvEXport", "eventlog.csv", "ID,DATE,account,Result,subject,rtnOK"),
                        (New FErrorLog, "mnuCsvExport", "errorlog.csv", "ID,ErrorCode,Date,Subject,From,To,Header,Body"),
@@ -288,12 +302,17 @@ Public Class ViewerTests
         For Each e In exports
             Using f As Form = e.Item1
                 f.Show()
+                ' The grid keeps its rows after the export (Mono's grid showed none).
+                Dim grid As DataGridView = f.Controls.Find("DataGridView1", False).Single()
+                Dim shown As String() = Column(grid, grid.Columns(0).Name)
                 Dim item As ToolStripItem = CType(f.GetType().GetProperty(e.Item2, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(f), ToolStripItem)
                 Dim file As String = Path.Combine(dir, e.Item3)
                 Assert.EndsWith("のエクスポートが終了しました。", Answering(Sub() Saving(file, Sub() item.PerformClick())).Last())
                 Dim lines As String() = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding("shift_jis"))
                 Assert.StartsWith(e.Item4, lines(0))
                 Assert.Contains(lines, Function(l) l.Contains("古い注文") Or l.Contains("受信処理を開始しました。"))
+                Assert.Equal(shown, Column(grid, grid.Columns(0).Name))
+                Assert.NotEmpty(shown)
             End Using
         Next
     End Sub

@@ -14,6 +14,7 @@ Public Class ViewerTests
     Private ReadOnly dir, target, book As String
 
     Public Sub New()
+        Main()
         dir = NewProfile()
         target = Path.Combine(dir, "target.mdb")
         book = Path.Combine(dir, "book.xls")
@@ -286,11 +287,9 @@ Public Class ViewerTests
 
     <Fact>
     Public Sub EventAndErrorLogsShowTheirRowsEachTimeTheMainMenuOpensThem()
-        Dim main As F_Calvibex = Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(F_Calvibex))
-        GC.SuppressFinalize(main)
         For i As Integer = 1 To 3
-            Modal(Of FLogData)(Sub() main.mnuEventLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"2件のメールを取り込みました。", "受信処理を開始しました。"}, Column(f.DataGridView1, "Result")))
-            Modal(Of FErrorLog)(Sub() main.mnuErrLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"問合せ", "古い注文"}, Column(f.DataGridView1, "Subject")))
+            Modal(Of FLogData)(Sub() Main().mnuEventLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"2件のメールを取り込みました。", "受信処理を開始しました。"}, Column(f.DataGridView1, "Result")))
+            Modal(Of FErrorLog)(Sub() Main().mnuErrLog_Click(Nothing, EventArgs.Empty), Sub(f) Assert.Equal({"問合せ", "古い注文"}, Column(f.DataGridView1, "Subject")))
         Next
     End Sub
 

@@ -40,10 +40,11 @@ Partial Friend Class FRegist
             End If
 
             ' The empty check must come first because Val("") returns 0, which would select
-            ' Option4. Empty and 1 both select Option3. Any other value leaves all three options
+            ' Option4. Empty (a new rule) is set to 1, as an Option3 already checked raises no
+            ' CheckedChanged to set it; 1 selects Option3. Any other value leaves all three options
             ' as they were.
             If subMode.Text = "" Then
-                Option3.Checked = True : Option4.Checked = False : Option5.Checked = False
+                subMode.Text = "1" : Option3.Checked = True : Option4.Checked = False : Option5.Checked = False
             ElseIf Val(subMode.Text) = 1 Then
                 Option3.Checked = True : Option4.Checked = False : Option5.Checked = False
             ElseIf Val(subMode.Text) = 0 Then

@@ -431,8 +431,8 @@ Partial Class FRegist
             If Not String.IsNullOrEmpty(SMTPPort.Text) Then
                 drNbitNewRow.Item("SMTPPort") = SMTPPort.Text   'SMTP認証ポート
             Else
-                ' An empty SMTP port saves 110.
-                drNbitNewRow.Item("SMTPPort") = 110   'SMTP認証ポート
+                ' An empty SMTP port saves 25, the standard SMTP port, as DataChange and loading use.
+                drNbitNewRow.Item("SMTPPort") = 25   'SMTP認証ポート
             End If
 
             '編集用データ作成

@@ -169,7 +169,7 @@ Public Class RuleTests
                             Return f.Ok_Button
                         End Function)
         ' A second rule, made after the first in the same editor, takes none of its settings; it
-        ' saves the subject mode the editor shows (Option3, 1).
+        ' saves the subject mode the editor shows (Option3, 1) and an empty SMTP port as 25.
         seen.AddRange(Edit(Sub() l.NewRuleButton.PerformClick(),
                            Function(f)
                                Fill(f, "本文")
@@ -189,7 +189,7 @@ Public Class RuleTests
         Assert.Equal({"注文", "0", "127.0.0.1", "1110", "garteren", "1", "1", "1", "11", "0", target, "orders", "1", "1", "1", "shift_jis", dir, "attach", "1", "from@example.jp", "to@example.jp", "127.0.0.1", "2525", "1", "smtpuser"},
                      {"MailSubject", "ReceiveMethod", "Pop3Server", "Pop3Port", "Pop3Account", "Apop", "NewMsgOnly", "TableMode", "Separator", "dbFileType", "FileName", "TableName", "HeaderPickOut", "ContentTypeCheck", "Validity",
                       "CharsetText", "AttachFolder", "AttachField1", "SendErrorMail", "FromAddress", "ToAddress", "SMTPServer", "SMTPPort", "SMTPAuth", "SMTPAccount"}.Select(Function(k) a(k).ToString()))
-        Assert.Equal({"3", "body", "0", "0", "", "", "", "0", "0", "1"}, {"TableMode", "MessageFld", "Apop", "SendErrorMail", "FromAddress", "SMTPServer", "SMTPPasswd", "Validity", "NewMsgOnly", "SubjectMode"}.Select(Function(k) b(k).ToString()))
+        Assert.Equal({"3", "body", "0", "0", "", "", "", "0", "0", "1", "25"}, {"TableMode", "MessageFld", "Apop", "SendErrorMail", "FromAddress", "SMTPServer", "SMTPPasswd", "Validity", "NewMsgOnly", "SubjectMode", "SMTPPort"}.Select(Function(k) b(k).ToString()))
         ' The list shows both, the enabled one highlighted.
         Assert.Equal({"本文 本文 メールサーバー 無効 False", "注文 注文 メールサーバー 有効 True"}, l.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)) & " " & (i.BackColor = Drawing.Color.Gold)).OrderBy(Function(t) t, StringComparer.Ordinal))
     End Sub

@@ -794,11 +794,12 @@ tmpFldEnd:
 
             cn.Close()
 
-            ' Returns 1 for a duplicate SettingName and 0 otherwise. When intFRegistOpenMode is 0,
-            ' any existing row with the name conflicts. In other modes one row is accepted and two
-            ' or more conflict. For example, a count of 1 gives 1 in mode 0 and 0 in mode 1.
+            ' Returns 1 for a duplicate SettingName and 0 otherwise. For a new rule (mode 0), a copy
+            ' (mode 2) or a rule renamed in the editor, any existing row with the name conflicts. A
+            ' rule saved under its own name (TargetSetting) accepts one row, its own; two or more
+            ' conflict.
             If tmpCount > 0 Then
-                If intFRegistOpenMode = 0 Then
+                If intFRegistOpenMode <> 1 Or SettingName.Text <> TargetSetting Then
                     outPut = 1
                 Else
                     If tmpCount = 1 Then

@@ -307,6 +307,13 @@ Public Class RuleTests
         ' Editing one of two rules that share a name finds the name in use too.
         [Select](l, "x")
         Assert.Equal({"同じ設定名がすでに使用されていますので変更してください。"}, Edit(Sub() l.ChangeRuleButton.PerformClick(), Function(f) f.Ok_Button))
+        ' So does a copy, or a rule renamed in the editor, saved under another rule's name.
+        For Each b In {l.CopyRuleButton, l.ChangeRuleButton}
+            Assert.Equal({"同じ設定名がすでに使用されていますので変更してください。"}, Edit(Sub() b.PerformClick(), Function(f)
+                                                                                                  f.SettingName.Text = "a"
+                                                                                                  Return f.Ok_Button
+                                                                                              End Function))
+        Next
         Assert.Equal(2, Rules().Count)
         Assert.Equal(3, Sql(defNbitFile, "SELECT ID FROM ConnectRule").Count)
     End Sub

@@ -122,7 +122,7 @@ Partial Class DialogTrial
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 15.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.OK_Button
-        Me.ClientSize = New System.Drawing.Size(538, 297)
+        Me.ClientSize = New System.Drawing.Size(700, 297)
         Me.Controls.Add(Me.PictureBox1)
         Me.Controls.Add(Me.OrderURL)
         Me.Controls.Add(Me.Label3)

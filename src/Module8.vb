@@ -1025,7 +1025,10 @@ Err_Renamed:
         strm = Nothing
 
         'コード推測してから、ReadTextメソッドで変換
-        m.BodyPart.Charset = System.Text.Encoding.GetEncoding(getCodePage(strCharset)).WebName
+        ' getCodePage gives 0 for an unknown name, and GetEncoding(0) is the system default ANSI
+        ' encoding.
+        Dim EncodeTarget As Encoding = System.Text.Encoding.GetEncoding(getCodePage(strCharset))
+        m.BodyPart.Charset = EncodeTarget.WebName
         Dim mStream = m.GetDecodedContentStream()
         Dim ss As String = mStream.ReadText(1)
         If ss = ChrW(&HFEFF) Then
@@ -1044,9 +1047,6 @@ Err_Renamed:
         ' For other charsets the result is converted to the target encoding and decoded with it.
         ' Characters the target cannot hold come back replaced.
         Dim UTF8Encoding As Encoding = System.Text.Encoding.UTF8
-        ' getCodePage gives 0 for an unknown name, and GetEncoding(0) is the system default ANSI
-        ' encoding.
-        Dim EncodeTarget As Encoding = System.Text.Encoding.GetEncoding(getCodePage(strCharset))
         Dim Bytes As Byte() = System.Text.Encoding.UTF8.GetBytes(result)
         Dim Bytes_After_Convert As Byte() = _
             System.Text.Encoding.Convert(UTF8Encoding, EncodeTarget, Bytes)

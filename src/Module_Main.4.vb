@@ -616,9 +616,10 @@ Line10:
                                 End If
                             End If
                         Else
-                            ' Each non-alternative part is decoded. bodyStr and BodyStrL are
-                            ' overwritten by every non-empty part, so the last one wins, while
-                            ' result collects all of them.
+                            ' Each non-alternative part goes through PartDecode, which saves
+                            ' attachments and returns plain text parts undecoded. bodyStr and
+                            ' BodyStrL are overwritten by every non-empty part, so the last one
+                            ' wins, while result collects all of them.
                             chk = PartDecode(Part(Cnt), c)
                             If chk <> "" Then
                                 bodyStr = HeaderStr & chk.Substring(0, chk.IndexOf(vbCrLf & vbCrLf))
@@ -758,11 +759,10 @@ Line10:
                     Dim retResult3 As String
                     Dim retResult4 As Byte()
 
-                    ' Mid and InStr are 1-based, so retResult1 keeps the header through the first
-                    ' CR of the blank line. Line breaks are removed before decoding because base64
-                    ' text is wrapped.
-                    retResult1 = Mid(result, 1, InStr(result, vbCrLf & vbCrLf))
-                    retResult2 = Mid(result, InStr(result, vbCrLf & vbCrLf) + 4)
+                    ' As in the branches above, the text part's body is decoded and its header
+                    ' kept. Line breaks are removed before decoding because base64 text is wrapped.
+                    retResult1 = bodyStr
+                    retResult2 = BodyStrL
                     retResult2 = Replace(retResult2, vbCrLf, "")
 
                     retResult4 = Base64Decode(retResult2)

@@ -196,26 +196,10 @@ Partial Module Module_Main
                             PartDecode = ""
                         End If
                     Else
-                        If strTransferEncoding = "quoted-printable" Then
-                            PartDecode = DecodeQP(charStr)
-                        ElseIf strTransferEncoding = "base64" Then
-                            Dim strFirst As String
-                            Dim strLast As String
-                            strFirst = Mid(charStr, 1, InStr(charStr, vbCrLf & vbCrLf))
-                            ' Mid and InStr count from 1. If InStr returns p, then p + 4 is the
-                            ' first character after CR LF CR LF. For "A" CR LF CR LF "xyz", InStr
-                            ' gives 2 and Mid starts at 6 with "xyz". This is the same text as
-                            ' charBody.
-                            strLast = Mid(charStr, InStr(charStr, vbCrLf & vbCrLf) + 4)
-                            Dim strData() As Byte
-                            strData = Convert.FromBase64String(strLast)
-                            ' The body is read as UTF-8 whatever strCharset says. It follows an empty
-                            ' header: AsciiMailSplit splits at the blank line, and would decode the
-                            ' text again under the part's own header.
-                            PartDecode = vbCrLf & vbCrLf & System.Text.Encoding.UTF8.GetString(strData)
-                        Else
-                            PartDecode = charStr
-                        End If
+                        ' The text part is returned with its own header and not decoded here:
+                        ' AsciiMailSplit decodes its body once, by the transfer encoding and
+                        ' charset that header declares.
+                        PartDecode = charStr
                     End If
                 ElseIf ResultArr(1) = "html" Then
                     If strTransferEncoding = "quoted-printable" Then

@@ -429,6 +429,7 @@ Module SubTable1
 getSubExcelFieldName_err:
         If Err.Number > 0 Then
             getSubExcelFieldName = 0 - Err.Number
+            FileClose(1)
         End If
         On Error GoTo 0
     End Function

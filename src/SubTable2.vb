@@ -535,6 +535,7 @@ getSubExcelFieldName2Exit:
             ' Errors in the counting pass return the negated error number. An odd count of values
             ' runs past the end of the file mid-record and ends here.
             getSubExcelFieldName2 = -Err.Number
+            FileClose(1)
         End If
         On Error GoTo 0
     End Function

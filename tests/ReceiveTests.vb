@@ -103,8 +103,13 @@ Public Class ReceiveTests
         Put("氏名:キューピー 次郎", "Shift_JIS", "quoted-printable")
         Put("--b1" & vbCrLf & "Content-Type: text/plain; charset=ISO-2022-JP" & vbCrLf & vbCrLf & Raw.GetString(Jis.GetBytes("氏名:マルチ 太郎")) & vbCrLf &
             "--b1" & vbCrLf & "Content-Type: text/html; charset=UTF-8" & vbCrLf & vbCrLf & "<p>x</p>" & vbCrLf & "--b1--" & vbCrLf, contentType:="multipart/alternative; boundary=""b1""")
+        ' Both parts base64, alone and nested in multipart/mixed.
+        Dim alt As String = "--b3" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("氏名:ベース64 次郎")) & vbCrLf &
+            "--b3" & vbCrLf & "Content-Type: text/html; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("<p>x</p>")) & vbCrLf & "--b3--" & vbCrLf
+        Put(alt, contentType:="multipart/alternative; boundary=""b3""")
+        Put("--b4" & vbCrLf & "Content-Type: multipart/alternative; boundary=""b3""" & vbCrLf & vbCrLf & alt & "--b4--" & vbCrLf, contentType:="multipart/mixed; boundary=""b4""")
         Receive()
-        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.All(Rows("orders", "Subject, [From]"), Sub(r) Assert.Equal("注文です|山田<yamada@example.jp>", String.Join("|", r)))
     End Sub
 
@@ -170,6 +175,16 @@ Public Class ReceiveTests
         Sql(target, "CREATE TABLE colors (色 TEXT(255), 明細No LONG, ID INTEGER PRIMARY KEY AUTOINCREMENT)")
         File.WriteAllText(Path.Combine(dir, "sub1.csv"), """品名："",""品名""" & vbCrLf & """数量："",""数量""" & vbCrLf & """備考："",""備考""" & vbCrLf, Utf8)
         File.WriteAllText(Path.Combine(dir, "sub2.csv"), """色＝"",""色""" & vbCrLf, Utf8)
+        ' A malformed file (an odd number of values) for the first, then the second sub table,
+        ' stops a receive before them and leaves the next file readable.
+        File.WriteAllText(Path.Combine(dir, "odd.csv"), """品名："",""品名"",""数量：""" & vbCrLf, Utf8)
+        For Each odd As Integer In {Rule("subTableFlag=1", "subTableName=items", "subExcelFileName=" & Path.Combine(dir, "odd.csv"), "mainLinkName=注文No", "subLinkName=注文No"),
+                                    Rule("subTableFlag=1", "subTableName=items", "subExcelFileName=" & Path.Combine(dir, "sub1.csv"), "mainLinkName=注文No", "subLinkName=注文No",
+                                         "subTableFlag2=1", "subTableName2=colors", "subExcelFileName2=" & Path.Combine(dir, "odd.csv"), "subTable2LinkName=明細No", "subTable1LinkName=明細No")}
+            Receive()
+            Assert.Equal("定義ファイルを確認してください。", Sql(eventLogFileName, "SELECT Result FROM eventLog").Last()(0))
+            Sql(defNbitFile, "UPDATE ConnectRule SET Validity=0 WHERE ID=?", odd)
+        Next
         Rule("subTableFlag=1", "subTableName=items", "subExcelFileName=" & Path.Combine(dir, "sub1.csv"), "mainLinkName=注文No", "subLinkName=注文No",
              "subTableFlag2=1", "subTableName2=colors", "subExcelFileName2=" & Path.Combine(dir, "sub2.csv"), "subTable2LinkName=明細No", "subTable1LinkName=明細No")
         Put("氏名:佐藤" & vbLf & "品名：りんご" & vbLf & "数量：3" & vbLf & "備考：赤い" & vbLf & "色＝赤" & vbLf & "色＝青" & vbLf &
@@ -188,22 +203,29 @@ Public Class ReceiveTests
     Public Sub AttachmentsAreSavedAndTheirPathsStored()
         Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255), Att1 TEXT(255), Att2 TEXT(255), Att3 TEXT(255))")
         Dim folder As String = Directory.CreateDirectory(Path.Combine(dir, "att")).FullName
+        Sql(target, "CREATE TABLE msgs (ID INTEGER PRIMARY KEY AUTOINCREMENT, Body MEMO)")
         Rule("AttachFolder=" & folder, "AttachField1=Att1", "AttachField2=Att2", "AttachField3=Att3")
+        Rule("AttachFolder=" & folder, "TableMode=3", "TableName=msgs", "MessageFld=Body", "MailDelete=1")
         Dim qp As String = String.Concat(Utf8.GetBytes("メモです").Select(Function(b) "=" & b.ToString("X2")))
         Dim jname As String = "=?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("写真.png")) & "?="
-        ' The text part 8bit, then base64.
-        For Each text As String In {vbCrLf & Raw.GetString(Utf8.GetBytes("氏名:添付 太郎")), "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("氏名:添付 太郎"))}
-            Put("--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & text & vbCrLf &
+        ' The text part 8bit, then base64, quoted-printable, and base64 in Shift_JIS, under an
+        ' outer 7bit header.
+        For Each text As String In {"UTF-8" & vbCrLf & vbCrLf & Raw.GetString(Utf8.GetBytes("氏名:添付 太郎")), "UTF-8" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("氏名:添付 太郎")),
+                                    "UTF-8" & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf & vbCrLf & String.Concat(Utf8.GetBytes("氏名:添付 太郎").Select(Function(b) "=" & b.ToString("X2"))),
+                                    "Shift_JIS" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Sjis.GetBytes("氏名:添付 太郎"))}
+            Put("--b2" & vbCrLf & "Content-Type: text/plain; charset=" & text & vbCrLf &
                 "--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf &
                 "Content-Disposition: attachment; filename=""memo.txt""" & vbCrLf & vbCrLf & qp & vbCrLf &
                 "--b2" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
                 "Content-Disposition: attachment; filename=""list.csv""" & vbCrLf & vbCrLf & Convert.ToBase64String(Sjis.GetBytes("品名,数量")) & vbCrLf &
                 "--b2" & vbCrLf & "Content-Type: image/png; name=""" & jname & """" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
                 "Content-Disposition: attachment; filename=""" & jname & """" & vbCrLf & vbCrLf & Convert.ToBase64String({1, 2, 3}) & vbCrLf & "--b2--" & vbCrLf,
-                contentType:="multipart/mixed; boundary=""b2""")
+                contentType:="multipart/mixed; boundary=""b2""" & vbCrLf & "Content-Transfer-Encoding: 7bit")
         Next
         Receive()
-        Assert.Equal(2, Rows("orders").Count)
+        Assert.Equal(4, Rows("orders").Count)
+        Assert.All(Rows("msgs", "Body"), Sub(r) Assert.Equal("氏名:添付 太郎", CStr(r(0)).TrimEnd()))
+        Assert.Equal("4通正常処理。4通削除。", Sql(eventLogFileName, "SELECT Result FROM eventLog").Last()(0))
         For Each r In Rows("orders", "氏名, Att1, Att2, Att3")
             Assert.Equal("添付 太郎", r(0))
             Assert.EndsWith("_memo.txt", CStr(r(1)))

@@ -24,6 +24,7 @@ Partial Class F_Calvibex
         If ClassRegistry.getLicensingValue() <> 1 Then
             DialogLicensing.StartPosition = FormStartPosition.CenterScreen
             DialogLicensing.ShowDialog()
+            DialogLicensing.Dispose()
         End If
 
         Dim intBaseVersion As Integer, intNowVersion As Integer, intRegVersion As Integer
@@ -212,6 +213,7 @@ Partial Class F_Calvibex
         If StateValue = -1 Then
             MessageBox.Show("レジストリに必要な情報がないので正常な処理ができません。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             DialogTrialEnd.ShowDialog()
+            DialogTrialEnd.Dispose()
             ToolStrip1.Enabled = False
             mnuConnect.Enabled = False
             mnuEstablish.Enabled = False
@@ -248,10 +250,12 @@ Partial Class F_Calvibex
                         Else
                             DialogTrial.StartPosition = FormStartPosition.CenterScreen
                             DialogTrial.ShowDialog()
+                            DialogTrial.Dispose()
                         End If
                     ElseIf dtmLimit < Now Then
                         DialogTrialEnd.StartPosition = FormStartPosition.CenterScreen
                         DialogTrialEnd.ShowDialog()
+                        DialogTrialEnd.Dispose()
                         mnuFile.Enabled = False
                         mnuConnect.Enabled = False
                         mnuEstablish.Enabled = False
@@ -422,11 +426,13 @@ Partial Class F_Calvibex
     ' ログ閲覧
     Public Sub mnuLookdb_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuLookdb.Click
         FLookDbMnu.ShowDialog()
+        FLookDbMnu.Dispose()
     End Sub
 
     ' メールボックス保守
     Public Sub mnuMailDel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuMailDel.Click
         FMailDel.ShowDialog()
+        FMailDel.Dispose()
     End Sub
 
     ' ===================================================================
@@ -496,6 +502,7 @@ Partial Class F_Calvibex
         ' mid-edit. It is re-enabled according to the possibly changed mode.
         Timer1.Enabled = False
         FConn.ShowDialog()
+        FConn.Dispose()
         If autoConnectMode = 0 Then
             Timer1.Enabled = False
         Else
@@ -559,24 +566,29 @@ Partial Class F_Calvibex
 
     Public Sub mnuMdbFile_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuMdbFile.Click
         FMdbMake.ShowDialog()
+        FMdbMake.Dispose()
     End Sub
 
     Public Sub mnuMdbSet_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuMdbSet.Click
         FMdbFile.ShowDialog()
+        FMdbFile.Dispose()
     End Sub
 
     Public Sub mnuRegKey_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuRegKey.Click
         RegLicense.ShowDialog()
+        RegLicense.Dispose()
     End Sub
 
     Public Sub mnuRegUser_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuRegUser.Click
         RegUser.ShowDialog()
+        RegUser.Dispose()
     End Sub
 
     Public Sub mnuServer_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuServer.Click
         With Me
         .Timer1.Enabled = False
         ConnectList.ShowDialog()
+        ConnectList.Dispose()
         If autoConnectMode = 0 Then
             .Timer1.Enabled = False
         Else
@@ -587,6 +599,7 @@ Partial Class F_Calvibex
 
     Public Sub mnuVersion_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuVersion.Click
         AboutVersion.ShowDialog()
+        AboutVersion.Dispose()
     End Sub
 
     Public Sub nmuHome_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles nmuHome.Click
@@ -674,6 +687,7 @@ Partial Class F_Calvibex
 
     Private Sub mnuRegServerKey_Click(sender As Object, e As EventArgs) Handles mnuRegServerKey.Click
         RegServerLicense.ShowDialog()
+        RegServerLicense.Dispose()
     End Sub
 
     Private Sub mnuRegClear_Click(sender As Object, e As EventArgs) Handles mnuRegClear.Click
@@ -709,6 +723,7 @@ Partial Class F_Calvibex
 
     Private Sub mnuAddField_Click(sender As Object, e As EventArgs) Handles mnuAddField.Click
         PartOption2.ShowDialog()
+        PartOption2.Dispose()
     End Sub
 
     Private Sub mnuPeriod_Click(sender As Object, e As EventArgs) Handles mnuPeriod.Click
@@ -768,9 +783,11 @@ Partial Class F_Calvibex
 
     Private Sub mnuLogDelete_Click(sender As Object, e As EventArgs) Handles mnuLogDelete.Click
         RegLogDelete.ShowDialog()
+        RegLogDelete.Dispose()
     End Sub
 
     Private Sub mnuSystemFile_Click(sender As Object, e As EventArgs) Handles mnuSystemFile.Click
         DialogMode.ShowDialog()
+        DialogMode.Dispose()
     End Sub
 End Class

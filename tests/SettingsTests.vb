@@ -118,6 +118,7 @@ Public Class SettingsTests
         make.Show()
         make.MdbFile.Text = file
         Assert.Equal({"同じ名前のファイルが既に存在します。"}, Press(make, make.Make_Button))
+        make.Dispose()
     End Sub
 
     <Fact>
@@ -154,6 +155,7 @@ Public Class SettingsTests
         Assert.Equal({"次のフィールドを追加しました。" & vbCrLf & "差出人" & vbCrLf & "本文"}, Press(part, part.Make_Button))
         Assert.Equal({"ID", "件名", "差出人", "本文"}, Rows(file, "PRAGMA table_info(mails)", 1))
         Assert.Equal({"追加したフィールドはありません。"}, Press(part, part.Make_Button))
+        part.Dispose()
     End Sub
 
     <Fact>
@@ -185,10 +187,12 @@ Public Class SettingsTests
         licence.Show()
         licence.Key1.Text = "AAAAAAAA" : licence.Key2.Text = "BBBBBBBB" : licence.Key3.Text = "CCCCCCCC"
         Assert.Equal({"シリアルコードが正しくありません。" & vbCrLf & "ユーザー情報とシリアルコードを確認してください。"}, Press(licence, licence.OK_Button))
+        licence.Dispose()
         Dim server As New RegServerLicense
         server.Show()
         server.Key1.Text = "AAAAAAAA" : server.Key2.Text = "BBBBBBBB" : server.Key3.Text = "CCCCCCCC"
         Assert.Equal({"サーバー用シリアルコードが正しくありません。" & vbCrLf & "ユーザー情報とシリアルコードを確認してください。"}, Press(server, server.OK_Button))
+        server.Dispose()
         Dim master = Reg.OpenSubKey("Software\Pelvolor\GarteRen\Master")
         Assert.Null(master.GetValue("Key1"))
         Assert.Null(master.GetValue("Key4"))

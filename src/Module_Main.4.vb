@@ -754,16 +754,13 @@ Line10:
                 ElseIf strTransferEncoding = "quoted-printable" Then
                     result = bodyStr + vbCrLf + vbCrLf + DecodeQPCharset(BodyStrL, strHeaderChar)
                 ElseIf strTransferEncoding = "base64" Then
-                    Dim retResult1 As String
                     Dim retResult2 As String
                     Dim retResult3 As String
                     Dim retResult4 As Byte()
 
                     ' As in the branches above, the text part's body is decoded and its header
                     ' kept. Line breaks are removed before decoding because base64 text is wrapped.
-                    retResult1 = bodyStr
-                    retResult2 = BodyStrL
-                    retResult2 = Replace(retResult2, vbCrLf, "")
+                    retResult2 = Replace(BodyStrL, vbCrLf, "")
 
                     retResult4 = Base64Decode(retResult2)
 
@@ -773,7 +770,7 @@ Line10:
                     If retResult3.IndexOf(vbCrLf) = -1 Then
                         retResult3 = retResult3.Replace(vbLf, vbCrLf)
                     End If
-                    result = retResult1 & vbCrLf & vbCrLf & retResult3 & vbCrLf
+                    result = bodyStr & vbCrLf & vbCrLf & retResult3 & vbCrLf
 
                 ElseIf strHeaderChar = "iso-2022-jp" Then
                     ' iso-2022-jp bodies with any other or unknown transfer encoding still go

@@ -488,6 +488,7 @@ Module ClassRegistry
             ' A missing key or missing Version value raises NullReferenceException. The key is
             ' then created and "" is returned. Other errors propagate.
             getVersionValue = regKey.GetValue("Version").ToString
+            regKey.Close()
         Catch ex As System.NullReferenceException
             regKey = My.Computer.Registry.CurrentUser.CreateSubKey(strKey)
             Return ""
@@ -712,6 +713,7 @@ Module ClassRegistry
             ' A missing key or WindowPos value returns the fixed default below instead of a stored
             ' position.
             getWindowPos = regKey.GetValue("WindowPos").ToString
+            regKey.Close()
         Catch ex As System.NullReferenceException
             regKey = My.Computer.Registry.CurrentUser.CreateSubKey(strKey)
             getWindowPos = "2,-4,-4,1288,778"
@@ -845,6 +847,7 @@ Module ClassRegistry
             ' A missing SystemFile value converts from Nothing to 0. A missing key is caught below
             ' and also gives 0.
             getSysFileType = regKey.GetValue("SystemFile")
+            regKey.Close()
         Catch ex As System.NullReferenceException
             regKey = My.Computer.Registry.CurrentUser.CreateSubKey(strKey)
             getSysFileType = 0

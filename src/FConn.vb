@@ -12,9 +12,8 @@ Public Class FConn
                     MessageBox.Show("自動取得間隔を設定してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
-                ' Val returns 0 for text that is not a number, so such input and the 0 set on
-                ' rejection both stop here.
-                If Val(.intervalVal.Text) < 3 Then
+                ' Text that is not a number, and the 0 set on rejection, both stop here.
+                If Not IsNumeric(.intervalVal.Text) OrElse Val(.intervalVal.Text) < 3 Then
                     MessageBox.Show("3分以上の間隔を指定してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     Exit Sub
                 End If
@@ -76,16 +75,16 @@ Public Class FConn
         If Not IsNumeric(intervalVal.Text) Then
             MessageBox.Show("半角数字で入力してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Else
-            If Integer.Parse(intervalVal.Text) < 3 Then
+            If CDbl(intervalVal.Text) < 3 Then
                 MessageBox.Show("3分以上の時間を設定してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 ' Setting 0 keeps autoConnectInterval unchanged and makes the OK check reject the
                 ' box.
                 intervalVal.Text = 0
-            ElseIf Integer.Parse(intervalVal.Text) >= 1440 Then
+            ElseIf CDbl(intervalVal.Text) >= 1440 Then
                 MessageBox.Show("1440分（24時間）以内の時間を設定してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 intervalVal.Text = 0
             Else
-                autoConnectInterval = Integer.Parse(intervalVal.Text)
+                autoConnectInterval = CInt(CDbl(intervalVal.Text))
             End If
         End If
     End Sub

@@ -85,6 +85,7 @@ Friend Class FDupliData
             DataGridView1.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 
 		Catch e As Exception
+			MessageBox.Show("データの読み込みの際に何らかのエラーが発生しました。" & vbCrLf & e.Message, _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 		Finally
 			If Not cn Is Nothing Then cn.Close()
 			Cursor.Current = System.Windows.Forms.Cursors.Default

@@ -67,6 +67,7 @@ Friend Class FLookDb
 
             End With
         Catch ex As Exception
+            MessageBox.Show("データの読み込みの際に何らかのエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             If Not cnDb Is Nothing Then
                 Call cnDb.Close()

@@ -508,11 +508,16 @@ Friend Class FMailDel
 
                 MailData = RTrim(txtHonbun.Text)
                 ' File number 1 is fixed, so no other file may hold that number while this runs.
-                FileOpen(1, dlg.FileName, OpenMode.Output)
-                ' Leading and trailing spaces of the whole body are dropped, and PrintLine adds a
-                ' line end.
-                PrintLine(1, Trim(MailData))
-                FileClose(1)
+                Try
+                    FileOpen(1, dlg.FileName, OpenMode.Output)
+                    ' Leading and trailing spaces of the whole body are dropped, and PrintLine adds a
+                    ' line end.
+                    PrintLine(1, Trim(MailData))
+                Catch ex As Exception
+                    MessageBox.Show("テキスト出力時にエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Finally
+                    FileClose(1)
+                End Try
 
             End If
 

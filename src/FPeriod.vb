@@ -28,6 +28,8 @@ Public Class FPeriod
             DbRead.Close()
 
         Catch ex As Exception
+        Finally
+            DbCon.Dispose()
         End Try
 
         Try

@@ -423,12 +423,12 @@ Partial Friend Class FRegist
 
             For Each myRow In myExcelSchema.Rows
                 ' Excel sheet names come back with a trailing "$", so "Sheet1$" becomes "Sheet1".
-                ' If a name has no "$", IndexOf returns -1 and Substring throws. The list has
-                ' already been cleared by then, so it is left partly filled and the error box is
-                ' shown.
+                ' A name with no "$", such as a defined name, is not a sheet and is not listed.
                 place = myRow.Item(2).IndexOf("$"c)
-                objString = myRow.Item(2).Substring(0, place)
-                TargetComboBox.Items.Add(objString)
+                If place >= 0 Then
+                    objString = myRow.Item(2).Substring(0, place)
+                    TargetComboBox.Items.Add(objString)
+                End If
             Next myRow
 
         Catch ex As Exception

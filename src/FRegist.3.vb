@@ -230,7 +230,7 @@ Partial Friend Class FRegist
                         HeaderPickOut.CheckState = System.Windows.Forms.CheckState.Unchecked 'チェックOFF
                     End If
                     ' TableMode 4 is the collate mode, and only the check box caption shows it.
-                    If drow.Item("TableMode") = 4 Then
+                    If IsDBNull(drow.Item("TableMode")) = False AndAlso drow.Item("TableMode") = 4 Then
                         Validity.Text = "この受信メール設定を有効にする（照合モード）"
                     Else
                         Validity.Text = "この受信メール設定を有効にする"
@@ -377,9 +377,9 @@ Partial Friend Class FRegist
                     Else
                         defDatabaseName.Text = ""
                     End If
-                    ' Unlike the other passwords, this one is tested against "" rather than with
-                    ' IsDBNull.
-                    If drow.Item("dbPassword") <> "" Then
+                    ' Unlike the other passwords, this one is also tested against "" after the
+                    ' IsDBNull test.
+                    If IsDBNull(drow.Item("dbPassword")) = False AndAlso drow.Item("dbPassword") <> "" Then
                         CryptFlag = "Pass" : wPassword = drow.Item("dbPassword") : Call Cryptogram.Decrypt(wPassword)
                         dbPasswd.Text = OrgPasswd
                     Else
@@ -479,6 +479,7 @@ Partial Friend Class FRegist
             End If
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
 

@@ -101,7 +101,7 @@ Partial Friend Class FRegist
                 TableName_Label.Location = New Point(11, 108)
                 defTableName.Location = New Point(106, 105)
 
-                Label_dbPasswd.Location = New Point(290, 105)
+                Label_dbPasswd.Location = New Point(290, 108)
                 dbPasswd.Location = New Point(362, 105)
 
                 Label_ExcelFileName.Location = New Point(11, 140)

@@ -122,6 +122,7 @@ Partial Friend Class FRegist
 			cn.Close()
 		Catch ex As System.Exception
 			'例外が発生した時の処理
+			MessageBox.Show(ex.Message, _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 		Finally
 			' Close can be called on a connection that is already closed, so this covers both the
 			' normal path and a failure after Open.
@@ -217,6 +218,7 @@ Partial Friend Class FRegist
 			cn.Close()
 		Catch ex As System.Exception
 			'例外が発生した時の処理
+			MessageBox.Show(ex.Message, _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 		Finally
 			If Not cn Is Nothing Then
 				'接続を閉じる（Nothingでない場合のみ処理）
@@ -277,6 +279,7 @@ Partial Friend Class FRegist
 			cn.Close()
 		Catch ex As System.Exception
 			'例外が発生した時の処理
+			MessageBox.Show(ex.Message, _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 		Finally
 			If Not cn Is Nothing Then
 				'接続を閉じる（Nothingでない場合のみ処理）

@@ -543,13 +543,14 @@ Partial Friend Class FRegist
 		If Button = System.Windows.Forms.DialogResult.OK Then 
 			If fDialog.FileName = "" Then 
 			Else
-				With fDialog.FileName
+				With fDialog.FileName.ToLower()
 					If dbf = 0 Then 
-						' EndsWith(String) is case-sensitive, so "DATA.MDB" fails this check and
-						' is rejected.
+						' The name is lowered first, so "DATA.MDB" passes this check like
+						' "data.mdb".
 						If .EndsWith(".mdb") = True Or .EndsWith(".mde") = True Then 
 						Else
 							System.Windows.Forms.MessageBox.Show("選択したファイルはAccessl2000-2003ではありません。", _AssemblyName, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+							Call fDialog.Dispose()
 							' Leaving here keeps defFileName and the fields cleared below
 							' unchanged.
 							Exit Sub
@@ -558,6 +559,7 @@ Partial Friend Class FRegist
 						If .EndsWith(".accdb") = True Or .EndsWith(".accde") = True Or .EndsWith(".accdr") = True Then 
 						Else
 							System.Windows.Forms.MessageBox.Show("選択したファイルはAccessl2007-2013ではありません。", _AssemblyName, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+							Call fDialog.Dispose()
 							Exit Sub
 						End If
 					ElseIf dbf = 10 Then 
@@ -566,12 +568,14 @@ Partial Friend Class FRegist
 						If .EndsWith(".xls") = True Then 
 						Else
 							System.Windows.Forms.MessageBox.Show("選択したファイルはExcel2000-2003ではありません。", _AssemblyName, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+							Call fDialog.Dispose()
 							Exit Sub
 						End If
 					ElseIf dbf = 11 Then 
 						If .EndsWith(".xlsx") = True Or .EndsWith(".xlsm") = True Or .EndsWith(".xlsb") = True Then 
 						Else
 							System.Windows.Forms.MessageBox.Show("選択したファイルはExcel2007-2013ではありません。", _AssemblyName, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+							Call fDialog.Dispose()
 							Exit Sub
 						End If
 					End If
@@ -583,9 +587,9 @@ Partial Friend Class FRegist
 		Else
 		End If
 		
-		' This runs after Cancel too. Whenever defFileName holds non-blank text, it is trimmed and
+		' After OK, whenever defFileName holds non-blank text, it is trimmed and
 		' the password, table name, collate and mark fields are cleared.
-		If Trim(defFileName.Text) = "" Then 
+		If Button <> System.Windows.Forms.DialogResult.OK Or Trim(defFileName.Text) = "" Then 
 		Else
 			defFileName.Text = Trim(defFileName.Text)
 			dbPasswd.Text = ""

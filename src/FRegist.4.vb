@@ -448,6 +448,7 @@ Partial Class FRegist
             ' the table unchanged.
             MessageBox.Show("受信メール設定の追加の際にエラーが発生しました。",
                 _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            DataAddition = -1
         Finally
             If Not adoConn Is Nothing Then
                 adoConn.Close()

@@ -360,6 +360,7 @@ Partial Friend Class FRegist
 
         Catch ex As Exception
             MessageBox.Show("受信メール設定の更新の際にエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            DataChange = -1
         Finally
             If Not con Is Nothing Then
                 ' Close may be called on an already closed connection, so this is harmless after

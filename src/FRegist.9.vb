@@ -88,6 +88,7 @@ Partial Friend Class FRegist
             Case 1
                 Fldcheck = DataChange() '変更
         End Select
+        If Fldcheck <> 0 Then GoTo Ekit
 
         ' The form closes before the list refresh. The rest of the handler still runs after Close
         ' returns.

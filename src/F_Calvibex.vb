@@ -33,7 +33,7 @@ Partial Class F_Calvibex
 
         Try
             strAppDataPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData) & "\Pelvolor\GarteRen"
-            strVirtualPath = System.Environment.UserName & "\AppData\Local\VisualStore\Program Files\GarteRen"
+            strVirtualPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData) & "\VisualStore\Program Files\GarteRen"
             strCommonAppDataPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData) & "\Pelvolor\" & _AssemblyName
             If Not System.IO.Directory.Exists(strAppDataPath) Then
                 System.IO.Directory.CreateDirectory(strAppDataPath & "\")
@@ -354,7 +354,7 @@ Partial Class F_Calvibex
 
     Private Sub DeleteReceiveLog()
         Try
-            Dim LogCon As New OleDb.OleDbConnection(setLogConnectionString())
+            Using LogCon As New OleDb.OleDbConnection(setLogConnectionString())
             LogCon.Open()
             Dim LogCom As OleDb.OleDbCommand
             ' This runs at every start, independent of the LogDelete rules. Receive-log rows whose
@@ -364,6 +364,7 @@ Partial Class F_Calvibex
             LogCom.ExecuteNonQuery()
             LogCom.Dispose()
             LogCon.Close()
+            End Using
         Catch ex As Exception
 
         End Try
@@ -448,6 +449,7 @@ Partial Class F_Calvibex
             For Each mStr In strARGS
                 If mStr.StartsWith("--auto") Then
                     AutoFlag = 1
+                    Exit For
                 Else
                     AutoFlag = 0
                 End If
@@ -745,6 +747,7 @@ Partial Class F_Calvibex
         LogCon.ConnectionString = setLogConnectionString() 'OLEDB接続文字列生成
         LogCom.Connection = LogCon
 
+        Try
         LogCon.Open()
         ' Each getLogSave value is a retention in days, and -1 keeps that log forever. For
         ' example, retention 7 on the 10th gives the 3rd at 00:00, and rows at or before that
@@ -778,7 +781,11 @@ Partial Class F_Calvibex
             LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
             LogCom.ExecuteNonQuery()
         End If
-        LogCon.Close()
+        Catch ex As Exception
+
+        Finally
+            LogCon.Close()
+        End Try
     End Sub
 
     Private Sub mnuLogDelete_Click(sender As Object, e As EventArgs) Handles mnuLogDelete.Click

@@ -623,7 +623,7 @@ Partial Module Module_Main
                 ' MainTableName goes into the SQL as written, without brackets, so it must already
                 ' be valid for the target database.
                 strSQLStat = "INSERT INTO " & MainTableName & " (" & strSQLStat1 & ") VALUES (" & strSQLStat2 & ")"
-                Dim cn As New OleDbConnection(setConnectionString)
+                Using cn As New OleDbConnection(setConnectionString)
                 cn.Open()
                 Dim cms As New OleDbCommand(strSQLStat, cn)
                 For Each paramValue As Object In paramValues
@@ -631,6 +631,7 @@ Partial Module Module_Main
                 Next
                 cms.ExecuteNonQuery()
                 cn.Close()
+                End Using
             ElseIf dbFileTypeFlag = 40 Or dbFileTypeFlag = 50 Then
                 If strSQLStat1 = "" Then
                     strSQLStat1 = MessageFldName
@@ -642,7 +643,7 @@ Partial Module Module_Main
                 paramValues.Add(MessageContent)
 
                 strSQLStat = "INSERT INTO " & MainTableName & " (" & strSQLStat1 & ") VALUES (" & strSQLStat2 & ")"
-                Dim cn As New OdbcConnection(setConnectionString)
+                Using cn As New OdbcConnection(setConnectionString)
                 cn.Open()
                 Dim cms As New OdbcCommand(strSQLStat, cn)
                 For Each paramValue As Object In paramValues
@@ -650,6 +651,7 @@ Partial Module Module_Main
                 Next
                 cms.ExecuteNonQuery()
                 cn.Close()
+                End Using
             End If
 
 

@@ -95,6 +95,7 @@ Partial Module Module_Main
                             OleDbCommand1.Parameters.AddWithValue("?", values(1).Trim)
                             OleDbCommand1.ExecuteNonQuery()
                         Catch ex As Exception
+                            OleDbConnection1.Close()
                             Return -302
                         End Try
                         If OleDbConnection1 IsNot Nothing Then
@@ -117,6 +118,7 @@ Partial Module Module_Main
                             OdbcCommand1.Parameters.AddWithValue("?", values(1).Trim)
                             OdbcCommand1.ExecuteNonQuery()
                         Catch ex As Exception
+                            OdbcConnection1.Close()
                             Return -302
                         End Try
                         If OdbcConnection1 IsNot Nothing Then
@@ -172,6 +174,7 @@ Partial Module Module_Main
                             Catch ex As Exception
                                 ' A failing line returns -302 at once; rows marked by earlier
                                 ' lines stay marked.
+                                OleDbConnection1.Close()
                                 Return -302
                             End Try
                             If OleDbConnection1 IsNot Nothing Then
@@ -191,6 +194,7 @@ Partial Module Module_Main
                                 OdbcCommand1.Parameters.AddWithValue("?", values(cnt1).Trim)
                                 OdbcCommand1.ExecuteNonQuery()
                             Catch ex As Exception
+                                OdbcConnection1.Close()
                                 Return -302
                             End Try
                             If OdbcConnection1 IsNot Nothing Then
@@ -464,7 +468,7 @@ Partial Module Module_Main
                     ResultString = HeaderTxt.Substring(tmpA, tmpB - tmpA)
                     getContentType = ResultString.Trim
                     Exit Function
-                ElseIf tmpB = -1 And tmpC >= 0 Then
+                ElseIf tmpC >= 0 And (tmpB = -1 Or tmpB > tmpC) Then
                     ResultString = HeaderTxt.Substring(tmpA, tmpC - tmpA)
                     getContentType = ResultString.Trim
                     Exit Function
@@ -516,9 +520,9 @@ Partial Module Module_Main
                     ResultString = HeaderTxtLow.Substring(tmpA, tmpC - tmpA).Trim
                 ElseIf tmpB = -1 And tmpC = -1 Then
                     ResultString = HeaderTxtLow.Substring(tmpA).Trim
-                ElseIf tmpB > tmpC Then
+                ElseIf tmpB > tmpC And tmpC >= 0 Then
                     ResultString = HeaderTxtLow.Substring(tmpA, tmpC - tmpA).Trim
-                ElseIf tmpB < tmpC Then
+                ElseIf tmpB < tmpC Or tmpC = -1 Then
                     ResultString = HeaderTxtLow.Substring(tmpA, tmpB - tmpA).Trim
                 Else
                     getCharset = ""
@@ -609,8 +613,9 @@ Partial Module Module_Main
         If tmpIndex(0) = tmpA Then
             tmpIndex(0) = tmpHeader.IndexOf(vbCrLf, tmpA + 2)
             kStart = tmpHeader.IndexOf("=?", tmpA + 2)
-            tmpString(0) = tmpHeader.Substring(kStart, tmpIndex(0) - tmpA).Trim
+            tmpString(0) = tmpHeader.Substring(kStart, tmpIndex(0) - kStart).Trim
         Else
+            kStart = tmpA
             tmpString(0) = tmpHeader.Substring(tmpA, tmpIndex(0) - tmpA).Trim
         End If
         '(日本語を含む文字列の始まりを検索)
@@ -707,9 +712,17 @@ Partial Module Module_Main
                 ' part of the name.
                 If tmpHeader.Substring(tmpIndex(i) + 2, 1) = " " Then 'ファイル名がつぎの行にある場合。20040301
                     tmpIndex(i + 1) = tmpHeader.IndexOf(vbCrLf, tmpIndex(i) + 3)
+                    If tmpIndex(i + 1) = -1 Then
+                        tmpIndex(i + 1) = tmpHeader.Length - 2
+                        b1 = True
+                    End If
                     tmpString(i + 1) = tmpHeader.Substring(tmpIndex(i) + 2, tmpIndex(i + 1) - tmpIndex(i)).Trim
                 ElseIf tmpHeader.Substring(tmpIndex(i) + 2, 1) = vbTab Then 'ファイル名がつぎの行にある場合の別解釈。20060706
                     tmpIndex(i + 1) = tmpHeader.IndexOf(vbCrLf, tmpIndex(i) + 3)
+                    If tmpIndex(i + 1) = -1 Then
+                        tmpIndex(i + 1) = tmpHeader.Length - 2
+                        b1 = True
+                    End If
                     tmpString(i + 1) = tmpHeader.Substring(tmpIndex(i) + 2, tmpIndex(i + 1) - tmpIndex(i)).Trim
                     tmpString(i + 1) = tmpString(i + 1).Replace(vbTab, "")
                 Else
@@ -794,6 +807,7 @@ Partial Module Module_Main
 
             Dim tmpA As Integer
             Dim tmpB As Integer
+            Dim tmpC As Integer
             Dim ResultString As String
             ' 22 is CR LF plus "content-disposition:" (20 characters).
             Dim addNum As Short = 22
@@ -807,10 +821,12 @@ Partial Module Module_Main
 
             If tmpA >= 0 Then
                 tmpB = HeaderTxt.IndexOf(";", tmpA + 2)
+                tmpC = HeaderTxt.IndexOf(vbCrLf, tmpA + 2)
+                If tmpC >= 0 And tmpC < tmpB Then tmpB = tmpC
                 tmpA = tmpA + addNum
                 ' tmpA is at least 22 here, so this branch always runs. The value ends at the
-                ' first ";" after the name; with no ";" the length is negative and the Catch
-                ' returns "".
+                ' first ";" after the name, or at the line end if that comes first; with no ";"
+                ' the length is negative and the Catch returns "".
                 If tmpA > 0 Then
                     ResultString = HeaderTxtLow.Substring(tmpA, tmpB - tmpA)
                     getDisposition = ResultString.ToLower.Trim

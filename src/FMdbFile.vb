@@ -66,8 +66,8 @@ Public Class FMdbFile
             MessageBox.Show("テーブル名を選択してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
-        ' checkDefTableName shows its own message on a wrong password but still returns 0, so
-        ' the file is opened here first; refilling the list clears the selection, so it is put back.
+        ' The file is opened here first, so a wrong password gets this message rather than
+        ' checkDefTableName's; refilling the list clears the selection, so it is put back.
         If Not getMdbTables() Then
             MessageBox.Show("ACCESSファイルを開けませんでした。ファイル名とパスワードをご確認ください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub

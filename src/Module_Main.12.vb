@@ -49,8 +49,9 @@ Partial Module Module_Main
             If tmpLineNo(0) = findPos Then
                 tmpLineNo(0) = tmpHeader.IndexOf(ControlChars.CrLf, findPos + 2)
                 tmpfindPos = tmpHeader.IndexOf("=?", (findPos + 2))
-                tmpStr(0) = tmpHeader.Substring(tmpfindPos, tmpLineNo(0) - findPos).Trim()
+                tmpStr(0) = tmpHeader.Substring(tmpfindPos, tmpLineNo(0) - tmpfindPos).Trim()
             Else
+                tmpfindPos = findPos
                 tmpStr(0) = tmpHeader.Substring(findPos, tmpLineNo(0) - findPos).Trim()
             End If
             'エンコーディング取得
@@ -107,7 +108,7 @@ Partial Module Module_Main
                     Loop
                     tmpStr(i) = tmpFrom.Replace(ControlChars.CrLf, "")
                 ElseIf findPosQ >= 0 Then
-                    tmpFrom = DecodeQP(tmpStr(i).Substring(findPosQ + encode, tmpStr(i).IndexOf("?=", findPosQ + encode) - (findPosQ + encode)))
+                    tmpFrom = tmpFrom + DecodeQP(tmpStr(i).Substring(findPosQ + encode, tmpStr(i).IndexOf("?=", findPosQ + encode) - (findPosQ + encode)))
                     tmpStr(i) = tmpFrom.Replace(ControlChars.CrLf, "")
                 Else
                     ' ESC $B is the ISO-2022-JP shift into JIS X 0208. Raw JIS text is converted;
@@ -251,15 +252,20 @@ ErrorCatch:
             If rs.Fields("TABLE_TYPE").Value = "TABLE" Then
                 If Trim(tmpTableName) = Trim(rs.Fields("TABLE_NAME").Value) Then
                     checkDefTableName = 0
+                    rs.Close()
+                    Cn.Close()
                     Exit Function
                 End If
             End If
             rs.MoveNext()
         Loop
+        rs.Close()
+        Cn.Close()
         checkDefTableName = -2
         Exit Function
 SKIP:
         MessageBox.Show("データベースのパスワードが正しくありません。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        checkDefTableName = -2
     End Function
 
     Sub getFieldName(ByRef tmpTableName As String)
@@ -342,6 +348,8 @@ SKIP:
                 tmpConnection.Close()
             End With
         Catch ex As Exception
+            MessageBox.Show("LinkNumMaxの処理でエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            LinkNumMax = -1
         Finally
             If tmpConnection IsNot Nothing Then
                 tmpConnection.Close()
@@ -519,10 +527,10 @@ SKIP:
                         ' "e-mail" matches "e_mail".
                         If keyStr = tmpStr Or "_" & keyStr = tmpStr Or Replace(keyStr, "-", "_") = tmpStr Then
                             fieldNo = mailNo(lineNo)
-                            ' The length comes from the untrimmed mailText line, minus two: one
-                            ' for the separator and one for the trailing CR. "Name:Taro\r" with
-                            ' the separator at 4 gives "Taro".
-                            rtnData = lineStr.Substring(sepPos + 1, mailText(lineNo).Length - sepPos - 2)
+                            ' The value runs from after the separator to the end of the line,
+                            ' without the trailing CR that lines after the first carry.
+                            ' "Name:Taro\r" with the separator at 4 gives "Taro".
+                            rtnData = lineStr.Substring(sepPos + 1).TrimEnd(ControlChars.Cr)
                             Select Case dbFileTypeFlag
                                 Case 0, 1, 20, 21, 30
                                     ' Types 201 and 203 always gather continuation lines. Types

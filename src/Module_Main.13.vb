@@ -167,6 +167,7 @@ Partial Module Module_Main
 			Exit Function
 		Catch ex As Exception
 			MessageBox.Show("getMailStrEの処理でエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+			getMailStrE = -1
 			Exit Function
 		End Try
 	End Function
@@ -218,7 +219,7 @@ Partial Module Module_Main
             ' with a colon.
             pos = mailText(iCnt).TrimStart().IndexOf(":") '//コロンの位置チェック
             If pos > 0 Then
-                tmpMailStr = LCase(RTrim(Left(LTrim(mailText(iCnt)), pos)))
+                tmpMailStr = LCase(RTrim(Left(mailText(iCnt).TrimStart(), pos)))
                 ' The mail label is lowercased and matches when it equals the field name exactly,
                 ' with hyphens read as underscores ("user-name" matches "user_name"), or with an
                 ' underscore prefixed ("id" matches "_id").
@@ -228,7 +229,7 @@ Partial Module Module_Main
 
 
 
-                    rtnValue = Mid(LTrim(mailText(iCnt)), pos + 2, mailText(iCnt).Length) '
+                    rtnValue = Mid(mailText(iCnt).TrimStart(), pos + 2, mailText(iCnt).Length) '
                     '''  10: char(256)～; 11: varchar(256)～; 12: blob sub type text; 13:clob のフィールドの処理
                     '***********2010-7-21  **********
                     If tmpType = 203 Or tmpType = 201 Then

@@ -228,8 +228,9 @@ Partial Module Module_Main
 
         Catch ex As Exception
 
-            ' After an error the message is shown, and the return value stays 0 as set at the
-            ' start.
+            ' After an error the message is shown, and the return value is -1 because no
+            ' field was set.
+            setTextStr = -1
             MessageBox.Show("setTextStrの処理でエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Function

@@ -27,7 +27,7 @@ Partial Module Module_Main
             Dim i As Integer
             Dim rtn As Short
             ' Returns 0 once one field is filled and -1 when no label matches. After an exception
-            ' the error box shows and 0 is returned.
+            ' the error box shows and -1 is returned.
             setTextStrEH = 0
             Dim pos As Integer, cnt As Integer
             Dim str1, str2 As String
@@ -241,6 +241,7 @@ Partial Module Module_Main
 
         Catch ex As Exception
             MessageBox.Show("setTextStrの処理でエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            setTextStrEH = -1
         End Try
 
     End Function
@@ -358,10 +359,10 @@ Partial Module Module_Main
                             ' no match, the starting ExcelCount comes back unchanged.
                             setTextStrE = CShort(i + 1)
                             If fieldMemoNo = i Then
-                                ' The memo is cut from tmpStr2, skipping the label length plus one
-                                ' character. Label "Note:" and "Note: abc" give Substring(6),
-                                ' which is "abc".
-                                fieldMemo = tmpStr2.Substring(ExcelField(i).ExcelName.Length + 1)
+                                ' The memo is cut from tmpStr2, skipping the label position and length
+                                ' plus one character. Label "Note:" and "Note: abc" give Substring(6),
+                                ' which is "abc". A label with no value gives an empty memo.
+                                fieldMemo = VB.Mid(tmpStr2, pos + ExcelField(i).ExcelName.Length + 2)
                             End If
                             Exit Function
                         End If

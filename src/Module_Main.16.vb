@@ -146,9 +146,11 @@ end_flag:
 
         ' MoveLast runs before RecordCount is read so the count covers all rows. That count then
         ' caps how many rows are updated.
-        adoRecordSet.MoveLast()
-        rowMaxCount = adoRecordSet.RecordCount
-        adoRecordSet.MoveFirst()
+        If Not adoRecordSet.EOF Then
+            adoRecordSet.MoveLast()
+            rowMaxCount = adoRecordSet.RecordCount
+            adoRecordSet.MoveFirst()
+        End If
 
         iCnt = 0
         Do Until adoRecordSet.EOF
@@ -169,6 +171,7 @@ erProc1:
         ArrangeDB = -1	'データベースの整理(中止)
         UpdateDb = False
         MessageBox.Show("データベースを開くことができません。ファイルを確認してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        adoConnect.Close()
         Exit Sub
     End Sub
 
@@ -245,6 +248,7 @@ erProc1:
             ' Any exception while reading the rule file, not only a missing file, ends in this
             ' message.
             MessageBox.Show("bppRule.nbsが存在しないためプログラムを起動できません。(1)", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            defaultCheck = -1
         Finally
             If adoConnect IsNot Nothing Then
                 adoConnect.Close()
@@ -284,6 +288,10 @@ erProc1:
             Next
 
         Catch ex As Exception
+        Finally
+            If oConnect IsNot Nothing AndAlso oConnect.State <> ObjectStateEnum.adStateClosed Then
+                oConnect.Close()
+            End If
         End Try
     End Sub
 
@@ -329,6 +337,9 @@ checkFieldName_Close:
         oConnect.Close()
 
 checkFieldName_Err:
+        If oConnect IsNot Nothing AndAlso oConnect.State <> ObjectStateEnum.adStateClosed Then
+            oConnect.Close()
+        End If
     End Function
 
     'レジストリの変更を行う
@@ -406,7 +417,7 @@ checkFieldName_Err:
         Try
             If Integer.Parse(RegVersion.Replace(".", "")) < 1042 Then
 
-                Dim adoConnect As New OleDbConnection(setEVLogConnectionString)
+                Using adoConnect As New OleDbConnection(setEVLogConnectionString)
                 adoConnect.Open()
 
                 ' If receiveLog already exists, CREATE TABLE fails and the Catch shows the failure
@@ -416,6 +427,7 @@ checkFieldName_Err:
                 myCommand = New OleDbCommand(strQuery, adoConnect)
                 myCommand.ExecuteNonQuery()
                 myCommand.Dispose()
+                End Using
 
             End If
         Catch e As Exception

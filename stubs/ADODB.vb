@@ -23,6 +23,11 @@ Namespace Global.ADODB
         adSchemaTables = 20
     End Enum
 
+    Public Enum ObjectStateEnum
+        adStateClosed = 0
+        adStateOpen = 1
+    End Enum
+
     Public Enum StreamTypeEnum
         adTypeBinary = 1
         adTypeText = 2
@@ -55,6 +60,13 @@ Namespace Global.ADODB
         Public Sub Close()
             If Db IsNot Nothing Then Db.Close()
         End Sub
+
+        Public ReadOnly Property State As ObjectStateEnum
+            Get
+                If Db IsNot Nothing AndAlso Db.State = ConnectionState.Open Then Return ObjectStateEnum.adStateOpen
+                Return ObjectStateEnum.adStateClosed
+            End Get
+        End Property
 
         ' adSchemaTables: TABLE_NAME, TABLE_TYPE, ... of every table.
         Public Function OpenSchema(ByVal Schema As SchemaEnum) As Recordset

@@ -245,7 +245,7 @@ Partial Module Module_Main
                     tmpUidl = Uidl
                     If tmpUidl.StartsWith("+OK") Then
                         ackend = tmpUidl.IndexOf(vbCrLf)
-                        tmpUidl = tmpUidl.Substring(ackend + 1)
+                        tmpUidl = tmpUidl.Substring(ackend + 2)
                     End If
 
                     tmpUidl = Replace(tmpUidl, vbCrLf & "." & vbCrLf, vbCrLf)
@@ -301,7 +301,7 @@ Partial Module Module_Main
                 Return 103 'パラメータエラー
             End If
 
-            For lngMailNo = 1 To i3
+            For lngMailNo = mLength To i3
 
                 FMailDel.lblInfo.Text = "メール受信処理中  " & lngMailNo & "/" & i3
                 Application.DoEvents()
@@ -421,7 +421,7 @@ Partial Module Module_Main
                     SendData("QUIT" & vbCrLf)
                     ReceiveData()
                     tcpClient.Close()
-                    Continue For
+                    Exit For
                 End If
 
                 Dim ackmsgtemp() As String
@@ -457,6 +457,7 @@ Partial Module Module_Main
                 _sslstream.AuthenticateAsClient(strPOP3ServerName)
 
             Catch ex As Exception
+                tcpClient.Close()
                 Return 100
             End Try
             '接続確立の応答を受信する
@@ -747,7 +748,7 @@ Partial Module Module_Main
 
                     _sslstream.Close()
                     tcpClient.Close()
-                    Continue For
+                    Exit For
                 End If
 
                 Dim ackmsgtemp2() As String

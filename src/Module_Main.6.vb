@@ -434,6 +434,11 @@ Partial Module Module_Main
 
 			' The loop starts at StMailNo. When StMailNo is greater than the mailbox count, the
 			' body never runs and no message is touched.
+			If StMailNo > lngMailAllCount Then
+				SendData("QUIT" & vbCrLf)
+				ReceiveData()
+				tcpclnt.Close()
+			End If
 			For lngMailNo = StMailNo To lngMailAllCount
 				If lngMailNo > lngMailAllCount Then
 					Exit For
@@ -479,7 +484,9 @@ Partial Module Module_Main
 					Try
 						lSize = _stream.Read(bdata, 0, bdata.Length)
 					Catch ex As Exception
-						Exit Do
+						tcpclnt.Close()
+						getMail = 104
+						Exit Function
 					End Try
 
 					bdata2 = New Byte(lSize - 1) {}
@@ -886,6 +893,7 @@ pass_flg:
 				End If
 
 			Catch ex As Exception
+				tcpclnt.Close()
 				getMail = 100
 				Exit Function
 			End Try
@@ -1074,6 +1082,14 @@ pass_flg:
 				Exit Function
 			End If
 
+			If StMailNo > lngMailAllCount Then
+				sendBytes = System.Text.Encoding.UTF8.GetBytes("QUIT" & vbCrLf)
+				_sslstream.Write(sendBytes)
+				_sslstream.Flush()
+				salut = ReadMessage(_sslstream)
+				_sslstream.Close()
+				tcpclnt.Close()
+			End If
 			For lngMailNo = StMailNo To lngMailAllCount
 				Application.DoEvents()
 				CheckSubFlag = 0

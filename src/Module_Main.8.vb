@@ -28,8 +28,8 @@ Partial Module Module_Main
 
 #Region "エラーメールの設定"
     Public Function ErrorNotification() As Short
-        Dim message As MailMessage
-        Dim smtp As SmtpClient
+        Dim message As MailMessage = Nothing
+        Dim smtp As SmtpClient = Nothing
         Dim subject As String
         Try
             subject = "Error notification by CalvibexPRO"
@@ -49,6 +49,9 @@ Partial Module Module_Main
             Return 0
         Catch ex As Exception
             Return -1
+        Finally
+            If message IsNot Nothing Then message.Dispose()
+            If smtp IsNot Nothing Then smtp.Dispose()
         End Try
     End Function
 #End Region
@@ -59,7 +62,7 @@ Partial Module Module_Main
         Dim strResult As String
         Dim strSQLCmd As String
         Dim strSubject As String
-        Dim sqlConn As OleDbConnection
+        Dim sqlConn As OleDbConnection = Nothing
         Dim sqlComm As OleDbCommand
         Try
             sqlConn = New OleDbConnection(setEVLogConnectionString)
@@ -89,6 +92,8 @@ Partial Module Module_Main
         Catch ex As Exception
             addEventLogStart = -1
             Exit Function
+        Finally
+            If sqlConn IsNot Nothing Then sqlConn.Close()
         End Try
     End Function
 
@@ -102,8 +107,8 @@ Partial Module Module_Main
         Dim strResult As String
         Dim strSQLCmd As String
         Dim strSubject As String
-        Dim sqlConn As OleDbConnection
-        Dim sqlComm As OleDbCommand
+        Dim sqlConn As OleDbConnection = Nothing
+        Dim sqlComm As OleDbCommand = Nothing
         Dim i As Integer
         Try
             addEventLog = 0
@@ -137,6 +142,9 @@ Partial Module Module_Main
         Catch ex As Exception
             addEventLog = 0
             Exit Function
+        Finally
+            If sqlComm IsNot Nothing Then sqlComm.Dispose()
+            If sqlConn IsNot Nothing Then sqlConn.Close()
         End Try
     End Function
 #End Region
@@ -181,11 +189,12 @@ Partial Module Module_Main
                 sqlDataRow("MessageID") = aryMessageID(i)
                 sqlDataSet.Tables("t_msgid").Rows.Add(sqlDataRow)
             Next i
-            ' The command builder generates the INSERT from the SELECT * above. Any error is
-            ' swallowed and the function returns 0.
+            ' The command builder generates the INSERT from the SELECT * above. Any error
+            ' makes the function return -1.
             sqlCommBldr = New OleDbCommandBuilder(sqlDataAdapter)
             sqlDataAdapter.Update(sqlDataSet, "t_msgid")
         Catch ex As Exception
+            AddMessageID = -1
         End Try
     End Function
 #End Region
@@ -231,7 +240,7 @@ Partial Module Module_Main
         Dim sqlCommBldr As OleDbCommandBuilder
         Dim TmpMsgNo As Integer
         Dim MaxMsgNo As Short
-        Dim MyReader As OleDbDataReader
+        Dim MyReader As OleDbDataReader = Nothing
         ' Spaces become line breaks so that number/UIDL pairs split the same way as lines. This
         ' also changes the caller's string, because it is passed ByRef.
         orgTextData = Replace(orgTextData, " ", ControlChars.CrLf)
@@ -280,6 +289,9 @@ Partial Module Module_Main
             ' A value above 32767 overflows Short, and the function then returns 0.
             MaxMsgNo = CShort(TmpMsgNo)
         Catch ex As Exception
+        Finally
+            If MyReader IsNot Nothing Then MyReader.Close()
+            sqlConn.Close()
         End Try
         Return MaxMsgNo
     End Function
@@ -288,7 +300,7 @@ Partial Module Module_Main
 #Region "最終読込ＵＩＤの更新"
     Public Function UidlCopy(ByRef rid As Short, ByRef lngMsgNo As Integer) As Integer
         Dim strSQL As String
-        Dim sqlConn As OleDbConnection
+        Dim sqlConn As OleDbConnection = Nothing
         Dim sqlComm As OleDbCommand
         Try
             sqlConn = New OleDbConnection(setEVLogConnectionString)
@@ -318,6 +330,9 @@ Partial Module Module_Main
             sqlComm.Dispose()
             sqlConn.Close()
         Catch ex As Exception
+            UidlCopy = -1
+        Finally
+            If sqlConn IsNot Nothing Then sqlConn.Close()
         End Try
     End Function
 #End Region

@@ -143,7 +143,7 @@ Module nbitcom
             getSystemDir = -1
         Else
             getSystemDir = 0
-            tmpSystemPath = StripTerminator(tmpBuffer)
+            tmpSystemPath = Left(tmpBuffer, tmpLong)
         End If
 
     End Function
@@ -162,11 +162,17 @@ Module nbitcom
         k = lastCharacter(path, "\")
         m = Len(path) - lastCharacter(path, ".")
 
-        subDirs = Mid(path, 4, k - 4)
+        subDirs = Mid(path, 4, Math.Max(k - 4, 0))
 
-        fileName = Mid(path, k + 1, Len(path) - k - m - 1)
+        If m < Len(path) - k Then
+            fileName = Mid(path, k + 1, Len(path) - k - m - 1)
 
-        suffix = Right(path, m)
+            suffix = Right(path, m)
+        Else
+            fileName = Mid(path, k + 1)
+
+            suffix = ""
+        End If
 
     End Function
 
@@ -261,12 +267,12 @@ TryAgain:
         pointY = pointD
         pointD = InStr(pointY + 1, LTrim(tmpDate), " ")
 
-        strRemind_Time = Mid(LTrim(tmpDate), pointY, pointD - pointY)
+        strRemind_Time = Trim(Mid(LTrim(tmpDate), pointY, pointD - pointY))
 
         pointY = pointD
 
         'Kết quả chuyển đổi theo DD/MM/YYYY và Time
-        tmpDate = Str(intDD) + "/" + Str(intMM) + "/" + Str(intYYYY) + " " + strRemind_Time
+        tmpDate = CStr(intDD) + "/" + CStr(intMM) + "/" + CStr(intYYYY) + " " + strRemind_Time
 
 
     End Function

@@ -108,8 +108,9 @@ Public Class ReceiveTests
             "--b3" & vbCrLf & "Content-Type: text/html; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("<p>x</p>")) & vbCrLf & "--b3--" & vbCrLf
         Put(alt, contentType:="multipart/alternative; boundary=""b3""")
         Put("--b4" & vbCrLf & "Content-Type: multipart/alternative; boundary=""b3""" & vbCrLf & vbCrLf & alt & "--b4--" & vbCrLf, contentType:="multipart/mixed; boundary=""b4""")
+        Put("  氏名:字下げ 太郎")                                            ' an indented label
         Receive()
-        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.All(Rows("orders", "Subject, [From]"), Sub(r) Assert.Equal("注文です|山田<yamada@example.jp>", String.Join("|", r)))
     End Sub
 
@@ -210,12 +211,14 @@ Public Class ReceiveTests
         Dim jname As String = "=?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("写真.png")) & "?="
         ' The text part 8bit, then base64, quoted-printable, and base64 in Shift_JIS, under an
         ' outer 7bit header.
+        ' The last mail's memo part has its disposition first, with no parameters.
         For Each text As String In {"UTF-8" & vbCrLf & vbCrLf & Raw.GetString(Utf8.GetBytes("氏名:添付 太郎")), "UTF-8" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Utf8.GetBytes("氏名:添付 太郎")),
                                     "UTF-8" & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf & vbCrLf & String.Concat(Utf8.GetBytes("氏名:添付 太郎").Select(Function(b) "=" & b.ToString("X2"))),
                                     "Shift_JIS" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf & vbCrLf & Convert.ToBase64String(Sjis.GetBytes("氏名:添付 太郎"))}
+            Dim memo As String = If(text.StartsWith("Shift_JIS"), "Content-Disposition: attachment" & vbCrLf & "Content-Type: text/plain; charset=UTF-8; name=""memo.txt""",
+                                    "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Disposition: attachment; filename=""memo.txt""")
             Put("--b2" & vbCrLf & "Content-Type: text/plain; charset=" & text & vbCrLf &
-                "--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf &
-                "Content-Disposition: attachment; filename=""memo.txt""" & vbCrLf & vbCrLf & qp & vbCrLf &
+                "--b2" & vbCrLf & memo & vbCrLf & "Content-Transfer-Encoding: quoted-printable" & vbCrLf & vbCrLf & qp & vbCrLf &
                 "--b2" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &
                 "Content-Disposition: attachment; filename=""list.csv""" & vbCrLf & vbCrLf & Convert.ToBase64String(Sjis.GetBytes("品名,数量")) & vbCrLf &
                 "--b2" & vbCrLf & "Content-Type: image/png; name=""" & jname & """" & vbCrLf & "Content-Transfer-Encoding: base64" & vbCrLf &

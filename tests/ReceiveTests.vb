@@ -359,7 +359,7 @@ Public Class ReceiveTests
         Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255))")
         Rule()
         Put("氏名:自動")
-        Dim info As New ProcessStartInfo("mono", "GarteRen.exe --auto") With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory}
+        Dim info As New ProcessStartInfo("mono", "GarteRen.exe --auto extra") With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory}
         info.EnvironmentVariables("HOME") = home
         Dim program As Process = Process.Start(info)
         Dim ended As Boolean = program.WaitForExit(60000)
@@ -391,6 +391,13 @@ Public Class ReceiveTests
             Dim conn As New FConn
             conn.Show()
             conn.Option4.Checked = True
+            ' Digits followed by letters are refused by OK too.
+            conn.intervalVal.Text = "12abc"
+            Assert.Equal({"半角数字で入力してください。", "3分以上の間隔を指定してください。"}, Answering(Sub()
+                                                                                         conn.intervalVal.Focus()
+                                                                                         conn.Close_Button.Focus()
+                                                                                         conn.Close_Button.PerformClick()
+                                                                                     End Sub))
             conn.intervalVal.Text = "5"
             conn.intervalVal.Focus()
             conn.Close_Button.Focus()                                      ' Leave accepts the interval

@@ -192,6 +192,17 @@ Public Class RuleTests
         Assert.Equal({"3", "body", "0", "0", "", "", "", "0", "0", "1", "25"}, {"TableMode", "MessageFld", "Apop", "SendErrorMail", "FromAddress", "SMTPServer", "SMTPPasswd", "Validity", "NewMsgOnly", "SubjectMode", "SMTPPort"}.Select(Function(k) b(k).ToString()))
         ' The list shows both, the enabled one highlighted.
         Assert.Equal({"本文 本文 メールサーバー 無効 False", "注文 注文 メールサーバー 有効 True"}, l.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) String.Join(" ", i.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(s) s.Text)) & " " & (i.BackColor = Drawing.Color.Gold)).OrderBy(Function(t) t, StringComparer.Ordinal))
+        ' A save that fails keeps the editor open.
+        Sql(defNbitFile, "CREATE TRIGGER refuse BEFORE INSERT ON ConnectRule BEGIN SELECT RAISE(ABORT, 'refused'); END")
+        Dim stayed As Boolean
+        OnShown(Of FRegist)(Sub(f)
+                                Fill(f, "三")
+                                Press(f, f.SSTab1.TabPages(0), f.Ok_Button)
+                                stayed = f.Visible
+                                If stayed Then Press(f, f.SSTab1.TabPages(0), f.CancelButton_Renamed)
+                            End Sub)
+        Assert.Equal({"受信メール設定の追加の際にエラーが発生しました。"}, Answering(Sub() l.NewRuleButton.PerformClick()))
+        Assert.True(stayed)
     End Sub
 
     <Fact>

@@ -1,4 +1,4 @@
-' Issue 5: receive from a folder of .eml files (ReceiveMethod 1, ConvertMail), and into the other
+' Receive from a folder of .eml files (ReceiveMethod 1, ConvertMail), and into the other
 ' database kinds FRegist offers: MySQL (DSN garteren_mysql, MariaDB) and PostgreSQL (DSN
 ' garteren_pg) through ODBC, Excel, SQL Server and Oracle through the OleDb stand-in's files.
 ' Each receive goes through the main window's handler as the program joins it.

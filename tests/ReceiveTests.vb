@@ -1,4 +1,4 @@
-' Issue 4: receive by POP3 into an Access database (a SQLite file through the OleDb stand-in),
+' Receive by POP3 into an Access database (a SQLite file through the OleDb stand-in),
 ' through the main window's handlers as the program joins them, against dovecot on loopback
 ' (user "receive", password "secret") and the SMTP sink on port 2525.
 Public Class ReceiveTests

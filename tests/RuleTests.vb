@@ -1,6 +1,6 @@
 Imports Mono.Data.Sqlite
 
-' Issue 3: the rule list (ConnectList, 設定 -> 受信メール設定) and the rule editor (FRegist) as the
+' The rule list (ConnectList, 設定 -> 受信メール設定) and the rule editor (FRegist) as the
 ' program joins them: the list's buttons pressed on the shown list, the editor (modal) filled and
 ' its OK or キャンセル pressed from a timer. Targets: an Access and an Excel file (SQLite files
 ' through the OleDb stand-in), the ODBC DSNs garteren_mysql and garteren_pg, dovecot on

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-' Issue 8: settings, registration, licence and trial dialogs, version, links and exit, through the
+' Settings, registration, licence and trial dialogs, version, links and exit, through the
 ' forms' own handlers (their buttons pressed on the shown form) and the main window's start.
 Public Class SettingsTests
     Private Shared ReadOnly Reg As RegistryKey = Registry.CurrentUser

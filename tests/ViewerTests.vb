@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-' Issue 7: the viewers. ファイル -> データベース出力閲覧 (FLookDbMnu and the FLookDb, FDupliData and
+' The viewers. ファイル -> データベース出力閲覧 (FLookDbMnu and the FLookDb, FDupliData and
 ' FTrueData it opens modally) over an Access and an Excel target (SQLite files through the OleDb
 ' stand-in) and the ODBC DSNs garteren_mysql and garteren_pg; イベントログ (FLogData), エラーメール
 ' ログ (FErrorLog), 受信メールログ (FReceiveLog) over bppLog.nbs; ログ削除ルール設定 (RegLogDelete)

@@ -90,11 +90,11 @@ Partial Module Module_Main
                                     ' first two. So vbCrLf & "ABC" becomes "ABC", and "A" & vbLf &
                                     ' "B" becomes "B". Line feeds further in are kept.
                                     If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                     ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                     Else
-                                        tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).ToString
                                     End If
                                     recCount = recCount + 1
                                 Catch ex As Exception
@@ -110,11 +110,11 @@ Partial Module Module_Main
                             Case OleDb.OleDbType.VarWChar
                                 Try
                                     If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                     ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                     Else
-                                        tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).ToString
                                     End If
                                     recCount = recCount + 1
                                 Catch ex As Exception
@@ -127,11 +127,11 @@ Partial Module Module_Main
                             Case OleDb.OleDbType.LongVarChar
                                 Try
                                     If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                     ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                     Else
-                                        tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).ToString
                                     End If
                                     recCount = recCount + 1
                                 Catch ex As Exception
@@ -144,11 +144,11 @@ Partial Module Module_Main
                             Case OleDb.OleDbType.LongVarWChar
                                 Try
                                     If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                     ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                     Else
-                                        tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).ToString
                                     End If
                                 Catch ex As Exception
                                     completeJobFlag = True
@@ -179,11 +179,11 @@ Partial Module Module_Main
                                 If dbFileTypeFlag = 40 Then
                                     Try
                                         If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                            tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                         ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                            tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                         Else
-                                            tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).ToString
                                         End If
                                         recCount = recCount + 1
                                     Catch ex As Exception
@@ -313,7 +313,7 @@ Partial Module Module_Main
                             ''---------------------------------------------------------------------
                             Case OleDb.OleDbType.Guid
                                 Try
-                                    tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                    tblRow(DBFieldName) = fieldData(i).ToString
                                     recCount = recCount + 1
                                 Catch ex As Exception
                                     completeJobFlag = True
@@ -394,11 +394,11 @@ Partial Module Module_Main
                                 If dbFileTypeFlag = 40 Then
                                     Try
                                         If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                            tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                         ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                            tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                         Else
-                                            tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).ToString
                                         End If
                                         recCount = recCount + 1
                                     Catch ex As Exception
@@ -407,11 +407,11 @@ Partial Module Module_Main
                                 Else
                                     Try
                                         If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                            tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                         ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                            tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                         Else
-                                            tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                            tblRow(DBFieldName) = fieldData(i).ToString
                                         End If
                                         recCount = recCount + 1
                                     Catch ex As Exception
@@ -434,7 +434,7 @@ Partial Module Module_Main
                             Case 230
                                 Try
                                     ' Stored as text, with no line-feed trimming.
-                                    tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                    tblRow(DBFieldName) = fieldData(i).ToString
                                     recCount = recCount + 1
                                 Catch ex As Exception
                                     completeJobFlag = True
@@ -445,11 +445,11 @@ Partial Module Module_Main
                             Case OleDb.OleDbType.IUnknown, 22, 18
                                 Try
                                     If fieldData(i).IndexOf(ControlChars.Lf) = 0 Then 'IF Chr(10) is first character, trim it
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(1).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(1).ToString
                                     ElseIf fieldData(i).IndexOf(ControlChars.Lf) = 1 Then
-                                        tblRow(DBFieldName) = CStr(fieldData(i).Substring(2).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).Substring(2).ToString
                                     Else
-                                        tblRow(DBFieldName) = CStr(fieldData(i).ToString)
+                                        tblRow(DBFieldName) = fieldData(i).ToString
                                     End If
                                     recCount = recCount + 1
                                 Catch ex As Exception

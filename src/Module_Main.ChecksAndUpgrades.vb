@@ -194,13 +194,13 @@ erProc1:
             ' Every row with Validity=True is read in turn, and each one overwrites the same
             ' globals. When several rows are valid, the last one read wins.
             Do Until Not myReader.Read()
-                strPOP3ServerName = Trim(CStr(myReader.Item("Pop3Server").ToString))
-                strPop3Account = Trim(CStr(myReader.Item("Pop3Account").ToString))
+                strPOP3ServerName = Trim(myReader.Item("Pop3Server").ToString)
+                strPop3Account = Trim(myReader.Item("Pop3Account").ToString)
                 ' CryptFlag is set before Decrypt, and the plain password is taken from OrgPasswd
                 ' after the call, not from its argument. Keep these steps in this order around the
                 ' call.
                 CryptFlag = "Pass"
-                stSenderName = Trim(CStr(myReader.Item("Pop3Password").ToString))
+                stSenderName = Trim(myReader.Item("Pop3Password").ToString)
                 Cryptogram.Decrypt(stSenderName)
                 strPop3Password = OrgPasswd
                 If myReader.Item("Apop") = True Then

@@ -40,7 +40,7 @@ Partial Module Module_Main
 
         Dim charHead As String
 
-        charHead = CStr(charStr.Substring(0, intP1))
+        charHead = charStr.Substring(0, intP1)
 
         charBody = charStr.Substring(intP1 + 4)
 
@@ -48,11 +48,11 @@ Partial Module Module_Main
 
         strHead = charHead.ToLower
 
-        strContentType = getContentType(CStr(charHead), strHead)
-        strCharset = getCharset(CStr(charHead), strHead)
-        strTransferEncoding = getTransferEncoding(CStr(charHead), strHead)
+        strContentType = getContentType(charHead, strHead)
+        strCharset = getCharset(charHead, strHead)
+        strTransferEncoding = getTransferEncoding(charHead, strHead)
         intCharset = getCodePage(strCharset)
-        strDisposition = getDisposition(CStr(charHead), strHead)
+        strDisposition = getDisposition(charHead, strHead)
 
         strAttachFileName = Nothing
 
@@ -75,7 +75,7 @@ Partial Module Module_Main
                         ' Directory parts are stripped so the file is written directly in
                         ' strAttachFolder. Only ".txt" or ".TXT" count as text here. Any other
                         ' casing goes to the base64 binary branch.
-                        strAttachFileName = AttachFileNameOnly(getAttachFileName(CStr(charHead), strHead))
+                        strAttachFileName = AttachFileNameOnly(getAttachFileName(charHead, strHead))
                         ' テキストファイルを添付している場合
                         If strAttachFileName.EndsWith(".txt") Or strAttachFileName.EndsWith(".TXT") Then
                             If strTransferEncoding = "quoted-printable" Then
@@ -219,7 +219,7 @@ Partial Module Module_Main
                     End If
                 ElseIf ResultArr(1) = "rfc822" Then
                     ' The embedded message is saved as its raw body, with no transfer decoding.
-                    strAttachFileName = AttachFileNameOnly(getAttachFileName(CStr(charHead), strHead))
+                    strAttachFileName = AttachFileNameOnly(getAttachFileName(charHead, strHead))
                     Try
                         Dim sw As System.IO.StreamWriter
                         Dim enc As System.Text.Encoding
@@ -248,7 +248,7 @@ Partial Module Module_Main
                     End If
                 End If
             Case "application"
-                strAttachFileName = AttachFileNameOnly(getAttachFileName(CStr(charHead), strHead))
+                strAttachFileName = AttachFileNameOnly(getAttachFileName(charHead, strHead))
                 ' テキストファイルを添付している場合
                 If strAttachFileName.EndsWith(".csv") Or strAttachFileName.EndsWith(".CSV") Then
                     If strTransferEncoding = "quoted-printable" Then
@@ -355,7 +355,7 @@ Partial Module Module_Main
                     PartDecode = ""
                 End If
             Case "image"
-                strAttachFileName = AttachFileNameOnly(getAttachFileName(CStr(charHead), strHead))
+                strAttachFileName = AttachFileNameOnly(getAttachFileName(charHead, strHead))
                 Dim bytArray() As Byte
                 ' As in the other binary branches, the body is decoded outside the Try, and errors
                 ' propagate to the caller after the Finally runs.
@@ -388,7 +388,7 @@ Partial Module Module_Main
                 End Try
                 PartDecode = ""
             Case "audio", "video", "model"
-                strAttachFileName = AttachFileNameOnly(getAttachFileName(CStr(charHead), strHead))
+                strAttachFileName = AttachFileNameOnly(getAttachFileName(charHead, strHead))
                 ' それ以外のファイルを添付している場合
                 Dim bytArray() As Byte
                 bytArray = Convert.FromBase64String(charBody)

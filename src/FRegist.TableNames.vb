@@ -371,35 +371,35 @@ Partial Friend Class FRegist
 
     'テーブル名一覧取得関数
     Private Sub getTableName(ByVal TargetComboBox As ComboBox)
-        Dim myExcelConnection As OleDbConnection
-        Dim myExcelSchema As DataTable
+        Dim myConnection As OleDbConnection
+        Dim mySchema As DataTable
         Dim myRow As DataRow
-        myExcelConnection = New OleDbConnection
+        myConnection = New OleDbConnection
 
         Try
 
-            myExcelConnection.ConnectionString = setDefConnectionString()
-            myExcelConnection.Open()
+            myConnection.ConnectionString = setDefConnectionString()
+            myConnection.Open()
             ' The restriction array is catalog, schema, table name, type. Only the type is set, so
             ' views and system tables are left out. Column 2 of each row is TABLE_NAME.
-            myExcelSchema = myExcelConnection.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New [Object]() {Nothing, Nothing, Nothing, "TABLE"})
+            mySchema = myConnection.GetOleDbSchemaTable(OleDb.OleDbSchemaGuid.Tables, New [Object]() {Nothing, Nothing, Nothing, "TABLE"})
             ' Closing here and again in Finally is harmless, because Close on a closed connection
             ' does nothing.
-            myExcelConnection.Close()
+            myConnection.Close()
 
             ' The list is cleared only after the schema read succeeds. If the connection or query
             ' fails, the old items stay.
             TargetComboBox.Items.Clear()
 
-            For Each myRow In myExcelSchema.Rows
+            For Each myRow In mySchema.Rows
                 TargetComboBox.Items.Add(myRow.Item(2))
             Next myRow
 
         Catch ex As Exception
             MessageBox.Show("テーブル名一覧取得時にエラーが発生しました", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            If Not myExcelConnection Is Nothing Then
-                myExcelConnection.Close()
+            If Not myConnection Is Nothing Then
+                myConnection.Close()
             End If
         End Try
     End Sub
@@ -441,19 +441,19 @@ Partial Friend Class FRegist
     End Sub
 
     Private Sub getTableNameORA(ByVal TargetComboBox As ComboBox)
-        Dim myExcelConnection As OleDbConnection
+        Dim myConnection As OleDbConnection
         Dim sqlcmd As OleDbCommand
         Dim sqlreader As OleDbDataReader
 
-        myExcelConnection = New OleDbConnection
+        myConnection = New OleDbConnection
 
         Try
 
-            myExcelConnection.ConnectionString = setDefConnectionString()
-            myExcelConnection.Open()
+            myConnection.ConnectionString = setDefConnectionString()
+            myConnection.Open()
 
             sqlcmd = New OleDbCommand
-            sqlcmd.Connection = myExcelConnection
+            sqlcmd.Connection = myConnection
             ' USER_TABLES lists only tables owned by the account in the connection string.
             sqlcmd.CommandText = "SELECT TABLE_NAME FROM USER_TABLES"
 
@@ -474,26 +474,26 @@ Partial Friend Class FRegist
         Finally
             ' The connection is closed on every path. The reader is closed only when the read loop
             ' finishes.
-            If Not myExcelConnection Is Nothing Then
-                myExcelConnection.Close()
+            If Not myConnection Is Nothing Then
+                myConnection.Close()
             End If
         End Try
     End Sub
 
     Private Sub getTableNameMySQL(ByVal TargetComboBox As ComboBox)
-        Dim myExcelConnection As Odbc.OdbcConnection
+        Dim myConnection As Odbc.OdbcConnection
         Dim sqlcmd As Odbc.OdbcCommand
         Dim sqlreader As Odbc.OdbcDataReader
 
-        myExcelConnection = New Odbc.OdbcConnection
+        myConnection = New Odbc.OdbcConnection
 
         Try
 
-            myExcelConnection.ConnectionString = setDefConnectionString()
-            myExcelConnection.Open()
+            myConnection.ConnectionString = setDefConnectionString()
+            myConnection.Open()
 
             sqlcmd = New Odbc.OdbcCommand
-            sqlcmd.Connection = myExcelConnection
+            sqlcmd.Connection = myConnection
             ' The column name of SHOW TABLES depends on the database name, so the value is read by
             ' ordinal 0.
             sqlcmd.CommandText = "show tables"
@@ -513,26 +513,26 @@ Partial Friend Class FRegist
         Catch ex As Exception
             MessageBox.Show("テーブル名一覧取得時にエラーが発生しました", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            If Not myExcelConnection Is Nothing Then
-                myExcelConnection.Close()
+            If Not myConnection Is Nothing Then
+                myConnection.Close()
             End If
         End Try
     End Sub
 
     Private Sub getTableNamePostgre(ByVal TargetComboBox As ComboBox)
-        Dim myExcelConnection As Odbc.OdbcConnection
+        Dim myConnection As Odbc.OdbcConnection
         Dim sqlcmd As Odbc.OdbcCommand
         Dim sqlreader As Odbc.OdbcDataReader
 
-        myExcelConnection = New Odbc.OdbcConnection
+        myConnection = New Odbc.OdbcConnection
 
         Try
 
-            myExcelConnection.ConnectionString = setDefConnectionString()
-            myExcelConnection.Open()
+            myConnection.ConnectionString = setDefConnectionString()
+            myConnection.Open()
 
             sqlcmd = New Odbc.OdbcCommand
-            sqlcmd.Connection = myExcelConnection
+            sqlcmd.Connection = myConnection
             ' Any table whose name starts with "pg" is skipped, not only system tables, and the
             ' information_schema schema is skipped too. Names are listed without a schema prefix
             ' and sorted by name.
@@ -553,8 +553,8 @@ Partial Friend Class FRegist
         Catch ex As Exception
             MessageBox.Show("テーブル名一覧取得時にエラーが発生しました", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            If Not myExcelConnection Is Nothing Then
-                myExcelConnection.Close()
+            If Not myConnection Is Nothing Then
+                myConnection.Close()
             End If
         End Try
     End Sub

@@ -355,15 +355,16 @@ Partial Class F_Calvibex
     Private Sub DeleteReceiveLog()
         Try
             Using LogCon As New OleDb.OleDbConnection(setLogConnectionString())
-            LogCon.Open()
-            Dim LogCom As OleDb.OleDbCommand
-            ' This runs at every start, independent of the LogDelete rules. Receive-log rows whose
-            ' HeaderDate is more than one month before now are removed. Any error is ignored.
-            Dim strSQL As String = "DELETE FROM receiveLog WHERE HeaderDate<DateAdd('m',-1,Now())"
-            LogCom = New OleDb.OleDbCommand(strSQL, LogCon)
-            LogCom.ExecuteNonQuery()
-            LogCom.Dispose()
-            LogCon.Close()
+                LogCon.Open()
+                Dim LogCom As OleDb.OleDbCommand
+                ' This runs at every start, independent of the LogDelete rules. Receive-log rows
+                ' whose HeaderDate is more than one month before now are removed. Any error is
+                ' ignored.
+                Dim strSQL As String = "DELETE FROM receiveLog WHERE HeaderDate<DateAdd('m',-1,Now())"
+                LogCom = New OleDb.OleDbCommand(strSQL, LogCon)
+                LogCom.ExecuteNonQuery()
+                LogCom.Dispose()
+                LogCon.Close()
             End Using
         Catch ex As Exception
 
@@ -748,39 +749,39 @@ Partial Class F_Calvibex
         LogCom.Connection = LogCon
 
         Try
-        LogCon.Open()
-        ' Each getLogSave value is a retention in days, and -1 keeps that log forever. For
-        ' example, retention 7 on the 10th gives the 3rd at 00:00, and rows at or before that
-        ' moment are deleted. The ? parameter is positional, so its name is ignored.
-        i = ClassRegistry.getLogSave1()
-        If i <> -1 Then
-            Lday = today.AddDays(i * (-1))
-            strSQL = "DELETE FROM eventLog WHERE Date<=?"
-            LogCom.CommandText = strSQL
-            LogCom.Parameters.Clear()
-            LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
-            LogCom.ExecuteNonQuery()
-        End If
+            LogCon.Open()
+            ' Each getLogSave value is a retention in days, and -1 keeps that log forever. For
+            ' example, retention 7 on the 10th gives the 3rd at 00:00, and rows at or before that
+            ' moment are deleted. The ? parameter is positional, so its name is ignored.
+            i = ClassRegistry.getLogSave1()
+            If i <> -1 Then
+                Lday = today.AddDays(i * (-1))
+                strSQL = "DELETE FROM eventLog WHERE Date<=?"
+                LogCom.CommandText = strSQL
+                LogCom.Parameters.Clear()
+                LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
+                LogCom.ExecuteNonQuery()
+            End If
 
-        j = ClassRegistry.getLogSave2()
-        If j <> -1 Then
-            Lday = today.AddDays(j * (-1))
-            strSQL = "DELETE FROM receiveLog WHERE HeaderDate<=?"
-            LogCom.CommandText = strSQL
-            LogCom.Parameters.Clear()
-            LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
-            LogCom.ExecuteNonQuery()
-        End If
+            j = ClassRegistry.getLogSave2()
+            If j <> -1 Then
+                Lday = today.AddDays(j * (-1))
+                strSQL = "DELETE FROM receiveLog WHERE HeaderDate<=?"
+                LogCom.CommandText = strSQL
+                LogCom.Parameters.Clear()
+                LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
+                LogCom.ExecuteNonQuery()
+            End If
 
-        k = ClassRegistry.getLogSave3()
-        If k <> -1 Then
-            Lday = today.AddDays(k * (-1))
-            strSQL = "DELETE FROM errorLog WHERE Date<=?"
-            LogCom.CommandText = strSQL
-            LogCom.Parameters.Clear()
-            LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
-            LogCom.ExecuteNonQuery()
-        End If
+            k = ClassRegistry.getLogSave3()
+            If k <> -1 Then
+                Lday = today.AddDays(k * (-1))
+                strSQL = "DELETE FROM errorLog WHERE Date<=?"
+                LogCom.CommandText = strSQL
+                LogCom.Parameters.Clear()
+                LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
+                LogCom.ExecuteNonQuery()
+            End If
         Catch ex As Exception
 
         Finally

@@ -624,13 +624,13 @@ Partial Module Module_Main
                 ' be valid for the target database.
                 strSQLStat = "INSERT INTO " & MainTableName & " (" & strSQLStat1 & ") VALUES (" & strSQLStat2 & ")"
                 Using cn As New OleDbConnection(setConnectionString)
-                cn.Open()
-                Dim cms As New OleDbCommand(strSQLStat, cn)
-                For Each paramValue As Object In paramValues
-                    cms.Parameters.AddWithValue("?", paramValue)
-                Next
-                cms.ExecuteNonQuery()
-                cn.Close()
+                    cn.Open()
+                    Dim cms As New OleDbCommand(strSQLStat, cn)
+                    For Each paramValue As Object In paramValues
+                        cms.Parameters.AddWithValue("?", paramValue)
+                    Next
+                    cms.ExecuteNonQuery()
+                    cn.Close()
                 End Using
             ElseIf dbFileTypeFlag = 40 Or dbFileTypeFlag = 50 Then
                 If strSQLStat1 = "" Then
@@ -644,13 +644,13 @@ Partial Module Module_Main
 
                 strSQLStat = "INSERT INTO " & MainTableName & " (" & strSQLStat1 & ") VALUES (" & strSQLStat2 & ")"
                 Using cn As New OdbcConnection(setConnectionString)
-                cn.Open()
-                Dim cms As New OdbcCommand(strSQLStat, cn)
-                For Each paramValue As Object In paramValues
-                    cms.Parameters.AddWithValue("?", paramValue)
-                Next
-                cms.ExecuteNonQuery()
-                cn.Close()
+                    cn.Open()
+                    Dim cms As New OdbcCommand(strSQLStat, cn)
+                    For Each paramValue As Object In paramValues
+                        cms.Parameters.AddWithValue("?", paramValue)
+                    Next
+                    cms.ExecuteNonQuery()
+                    cn.Close()
                 End Using
             End If
 

@@ -418,15 +418,15 @@ checkFieldName_Err:
             If Integer.Parse(RegVersion.Replace(".", "")) < 1042 Then
 
                 Using adoConnect As New OleDbConnection(setEVLogConnectionString)
-                adoConnect.Open()
+                    adoConnect.Open()
 
-                ' If receiveLog already exists, CREATE TABLE fails and the Catch shows the failure
-                ' message.
-                Dim strQuery As String = "CREATE TABLE receiveLog(MailNo Long,ErrorCode TEXT(50),HeaderFrom TEXT(255),HeaderSubject TEXT(255),HeaderDate TEXT(255),HeaderType TEXT(50),MailSize Long,HeaderTo TEXT(255),MessageID TEXT(255))"
-                Dim myCommand As OleDbCommand
-                myCommand = New OleDbCommand(strQuery, adoConnect)
-                myCommand.ExecuteNonQuery()
-                myCommand.Dispose()
+                    ' If receiveLog already exists, CREATE TABLE fails and the Catch shows the failure
+                    ' message.
+                    Dim strQuery As String = "CREATE TABLE receiveLog(MailNo Long,ErrorCode TEXT(50),HeaderFrom TEXT(255),HeaderSubject TEXT(255),HeaderDate TEXT(255),HeaderType TEXT(50),MailSize Long,HeaderTo TEXT(255),MessageID TEXT(255))"
+                    Dim myCommand As OleDbCommand
+                    myCommand = New OleDbCommand(strQuery, adoConnect)
+                    myCommand.ExecuteNonQuery()
+                    myCommand.Dispose()
                 End Using
 
             End If

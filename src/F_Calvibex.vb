@@ -33,7 +33,7 @@ Partial Class F_Calvibex
 
         Try
             strAppDataPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData) & "\Pelvolor\GarteRen"
-            strVirtualPath = System.Environment.UserName & "\AppData\Local\VisualStore\Program Files\GarteRen"
+            strVirtualPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData) & "\VisualStore\Program Files\GarteRen"
             strCommonAppDataPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData) & "\Pelvolor\" & _AssemblyName
             If Not System.IO.Directory.Exists(strAppDataPath) Then
                 System.IO.Directory.CreateDirectory(strAppDataPath & "\")
@@ -354,16 +354,18 @@ Partial Class F_Calvibex
 
     Private Sub DeleteReceiveLog()
         Try
-            Dim LogCon As New OleDb.OleDbConnection(setLogConnectionString())
-            LogCon.Open()
-            Dim LogCom As OleDb.OleDbCommand
-            ' This runs at every start, independent of the LogDelete rules. Receive-log rows whose
-            ' HeaderDate is more than one month before now are removed. Any error is ignored.
-            Dim strSQL As String = "DELETE FROM receiveLog WHERE HeaderDate<DateAdd('m',-1,Now())"
-            LogCom = New OleDb.OleDbCommand(strSQL, LogCon)
-            LogCom.ExecuteNonQuery()
-            LogCom.Dispose()
-            LogCon.Close()
+            Using LogCon As New OleDb.OleDbConnection(setLogConnectionString())
+                LogCon.Open()
+                Dim LogCom As OleDb.OleDbCommand
+                ' This runs at every start, independent of the LogDelete rules. Receive-log rows
+                ' whose HeaderDate is more than one month before now are removed. Any error is
+                ' ignored.
+                Dim strSQL As String = "DELETE FROM receiveLog WHERE HeaderDate<DateAdd('m',-1,Now())"
+                LogCom = New OleDb.OleDbCommand(strSQL, LogCon)
+                LogCom.ExecuteNonQuery()
+                LogCom.Dispose()
+                LogCon.Close()
+            End Using
         Catch ex As Exception
 
         End Try
@@ -448,6 +450,7 @@ Partial Class F_Calvibex
             For Each mStr In strARGS
                 If mStr.StartsWith("--auto") Then
                     AutoFlag = 1
+                    Exit For
                 Else
                     AutoFlag = 0
                 End If
@@ -745,40 +748,45 @@ Partial Class F_Calvibex
         LogCon.ConnectionString = setLogConnectionString() 'OLEDB接続文字列生成
         LogCom.Connection = LogCon
 
-        LogCon.Open()
-        ' Each getLogSave value is a retention in days, and -1 keeps that log forever. For
-        ' example, retention 7 on the 10th gives the 3rd at 00:00, and rows at or before that
-        ' moment are deleted. The ? parameter is positional, so its name is ignored.
-        i = ClassRegistry.getLogSave1()
-        If i <> -1 Then
-            Lday = today.AddDays(i * (-1))
-            strSQL = "DELETE FROM eventLog WHERE Date<=?"
-            LogCom.CommandText = strSQL
-            LogCom.Parameters.Clear()
-            LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
-            LogCom.ExecuteNonQuery()
-        End If
+        Try
+            LogCon.Open()
+            ' Each getLogSave value is a retention in days, and -1 keeps that log forever. For
+            ' example, retention 7 on the 10th gives the 3rd at 00:00, and rows at or before that
+            ' moment are deleted. The ? parameter is positional, so its name is ignored.
+            i = ClassRegistry.getLogSave1()
+            If i <> -1 Then
+                Lday = today.AddDays(i * (-1))
+                strSQL = "DELETE FROM eventLog WHERE Date<=?"
+                LogCom.CommandText = strSQL
+                LogCom.Parameters.Clear()
+                LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
+                LogCom.ExecuteNonQuery()
+            End If
 
-        j = ClassRegistry.getLogSave2()
-        If j <> -1 Then
-            Lday = today.AddDays(j * (-1))
-            strSQL = "DELETE FROM receiveLog WHERE HeaderDate<=?"
-            LogCom.CommandText = strSQL
-            LogCom.Parameters.Clear()
-            LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
-            LogCom.ExecuteNonQuery()
-        End If
+            j = ClassRegistry.getLogSave2()
+            If j <> -1 Then
+                Lday = today.AddDays(j * (-1))
+                strSQL = "DELETE FROM receiveLog WHERE HeaderDate<=?"
+                LogCom.CommandText = strSQL
+                LogCom.Parameters.Clear()
+                LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
+                LogCom.ExecuteNonQuery()
+            End If
 
-        k = ClassRegistry.getLogSave3()
-        If k <> -1 Then
-            Lday = today.AddDays(k * (-1))
-            strSQL = "DELETE FROM errorLog WHERE Date<=?"
-            LogCom.CommandText = strSQL
-            LogCom.Parameters.Clear()
-            LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
-            LogCom.ExecuteNonQuery()
-        End If
-        LogCon.Close()
+            k = ClassRegistry.getLogSave3()
+            If k <> -1 Then
+                Lday = today.AddDays(k * (-1))
+                strSQL = "DELETE FROM errorLog WHERE Date<=?"
+                LogCom.CommandText = strSQL
+                LogCom.Parameters.Clear()
+                LogCom.Parameters.Add("@Lday", OleDb.OleDbType.Date).Value = Lday
+                LogCom.ExecuteNonQuery()
+            End If
+        Catch ex As Exception
+
+        Finally
+            LogCon.Close()
+        End Try
     End Sub
 
     Private Sub mnuLogDelete_Click(sender As Object, e As EventArgs) Handles mnuLogDelete.Click

@@ -146,9 +146,11 @@ end_flag:
 
         ' MoveLast runs before RecordCount is read so the count covers all rows. That count then
         ' caps how many rows are updated.
-        adoRecordSet.MoveLast()
-        rowMaxCount = adoRecordSet.RecordCount
-        adoRecordSet.MoveFirst()
+        If Not adoRecordSet.EOF Then
+            adoRecordSet.MoveLast()
+            rowMaxCount = adoRecordSet.RecordCount
+            adoRecordSet.MoveFirst()
+        End If
 
         iCnt = 0
         Do Until adoRecordSet.EOF
@@ -169,6 +171,7 @@ erProc1:
         ArrangeDB = -1	'データベースの整理(中止)
         UpdateDb = False
         MessageBox.Show("データベースを開くことができません。ファイルを確認してください。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        adoConnect.Close()
         Exit Sub
     End Sub
 
@@ -191,13 +194,13 @@ erProc1:
             ' Every row with Validity=True is read in turn, and each one overwrites the same
             ' globals. When several rows are valid, the last one read wins.
             Do Until Not myReader.Read()
-                strPOP3ServerName = Trim(CStr(myReader.Item("Pop3Server").ToString))
-                strPop3Account = Trim(CStr(myReader.Item("Pop3Account").ToString))
+                strPOP3ServerName = Trim(myReader.Item("Pop3Server").ToString)
+                strPop3Account = Trim(myReader.Item("Pop3Account").ToString)
                 ' CryptFlag is set before Decrypt, and the plain password is taken from OrgPasswd
                 ' after the call, not from its argument. Keep these steps in this order around the
                 ' call.
                 CryptFlag = "Pass"
-                stSenderName = Trim(CStr(myReader.Item("Pop3Password").ToString))
+                stSenderName = Trim(myReader.Item("Pop3Password").ToString)
                 Cryptogram.Decrypt(stSenderName)
                 strPop3Password = OrgPasswd
                 If myReader.Item("Apop") = True Then
@@ -245,6 +248,7 @@ erProc1:
             ' Any exception while reading the rule file, not only a missing file, ends in this
             ' message.
             MessageBox.Show("bppRule.nbsが存在しないためプログラムを起動できません。(1)", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            defaultCheck = -1
         Finally
             If adoConnect IsNot Nothing Then
                 adoConnect.Close()
@@ -284,6 +288,10 @@ erProc1:
             Next
 
         Catch ex As Exception
+        Finally
+            If oConnect IsNot Nothing AndAlso oConnect.State <> ObjectStateEnum.adStateClosed Then
+                oConnect.Close()
+            End If
         End Try
     End Sub
 
@@ -329,6 +337,9 @@ checkFieldName_Close:
         oConnect.Close()
 
 checkFieldName_Err:
+        If oConnect IsNot Nothing AndAlso oConnect.State <> ObjectStateEnum.adStateClosed Then
+            oConnect.Close()
+        End If
     End Function
 
     'レジストリの変更を行う
@@ -406,16 +417,17 @@ checkFieldName_Err:
         Try
             If Integer.Parse(RegVersion.Replace(".", "")) < 1042 Then
 
-                Dim adoConnect As New OleDbConnection(setEVLogConnectionString)
-                adoConnect.Open()
+                Using adoConnect As New OleDbConnection(setEVLogConnectionString)
+                    adoConnect.Open()
 
-                ' If receiveLog already exists, CREATE TABLE fails and the Catch shows the failure
-                ' message.
-                Dim strQuery As String = "CREATE TABLE receiveLog(MailNo Long,ErrorCode TEXT(50),HeaderFrom TEXT(255),HeaderSubject TEXT(255),HeaderDate TEXT(255),HeaderType TEXT(50),MailSize Long,HeaderTo TEXT(255),MessageID TEXT(255))"
-                Dim myCommand As OleDbCommand
-                myCommand = New OleDbCommand(strQuery, adoConnect)
-                myCommand.ExecuteNonQuery()
-                myCommand.Dispose()
+                    ' If receiveLog already exists, CREATE TABLE fails and the Catch shows the failure
+                    ' message.
+                    Dim strQuery As String = "CREATE TABLE receiveLog(MailNo Long,ErrorCode TEXT(50),HeaderFrom TEXT(255),HeaderSubject TEXT(255),HeaderDate TEXT(255),HeaderType TEXT(50),MailSize Long,HeaderTo TEXT(255),MessageID TEXT(255))"
+                    Dim myCommand As OleDbCommand
+                    myCommand = New OleDbCommand(strQuery, adoConnect)
+                    myCommand.ExecuteNonQuery()
+                    myCommand.Dispose()
+                End Using
 
             End If
         Catch e As Exception

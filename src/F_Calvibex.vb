@@ -364,7 +364,6 @@ Partial Class F_Calvibex
                 LogCom = New OleDb.OleDbCommand(strSQL, LogCon)
                 LogCom.ExecuteNonQuery()
                 LogCom.Dispose()
-                LogCon.Close()
             End Using
         Catch ex As Exception
 

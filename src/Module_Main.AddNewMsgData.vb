@@ -630,7 +630,6 @@ Partial Module Module_Main
                         cms.Parameters.AddWithValue("?", paramValue)
                     Next
                     cms.ExecuteNonQuery()
-                    cn.Close()
                 End Using
             ElseIf dbFileTypeFlag = 40 Or dbFileTypeFlag = 50 Then
                 If strSQLStat1 = "" Then
@@ -650,7 +649,6 @@ Partial Module Module_Main
                         cms.Parameters.AddWithValue("?", paramValue)
                     Next
                     cms.ExecuteNonQuery()
-                    cn.Close()
                 End Using
             End If
 

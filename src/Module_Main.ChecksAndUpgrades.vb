@@ -334,7 +334,6 @@ erProc1:
 
 checkFieldName_Close:
         oRecordSet.Close()
-        oConnect.Close()
 
 checkFieldName_Err:
         If oConnect IsNot Nothing AndAlso oConnect.State <> ObjectStateEnum.adStateClosed Then

@@ -42,7 +42,6 @@ Partial Module Module_Main
             End If
             smtp.Port = SMTPPortNo
             smtp.Send(message)
-            message.Dispose()
             ' The report is cleared only after a successful send, so after a failed send the next
             ' entries keep adding to the same report.
             strLineData = Nothing
@@ -87,7 +86,6 @@ Partial Module Module_Main
             sqlComm.Parameters.AddWithValue("@subject", strSubject)
             sqlComm.ExecuteNonQuery()
             sqlComm.Dispose()
-            sqlConn.Close()
             Return 0
         Catch ex As Exception
             addEventLogStart = -1
@@ -137,7 +135,6 @@ Partial Module Module_Main
                 sqlComm.Dispose()
                 If rtnInfo(i).rtnOK > 0 Then addEventLog = addEventLog + 1
             Next i
-            sqlConn.Close()
             Return addEventLog
         Catch ex As Exception
             addEventLog = 0
@@ -328,7 +325,6 @@ Partial Module Module_Main
             sqlComm = New OleDbCommand(strSQL, sqlConn)
             sqlComm.ExecuteNonQuery()
             sqlComm.Dispose()
-            sqlConn.Close()
         Catch ex As Exception
             UidlCopy = -1
         Finally

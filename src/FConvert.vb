@@ -302,9 +302,12 @@ Public Class FConvert
             ' ファイルを閉じる
             sr.Close()
 
-            ' Each file must contain a blank line (CRLF CRLF). Without one, IndexOf returns -1 and
-            ' Substring throws, which ends the handler.
+            ' A file without a blank line (CRLF CRLF) is no mail to process and is skipped.
             posMischar = workText.IndexOf(vbCrLf & vbCrLf)
+            If posMischar = -1 Then
+                i += 1
+                GoTo nextFileCnt
+            End If
             ' The Module8 getters below take no arguments and read tmpHeader, so tmpHeader must be
             ' set before they are called.
             tmpHeader = workText.Substring(0, posMischar)
@@ -338,10 +341,10 @@ Public Class FConvert
 
             '-------------------------------------------------[AsciiMailSplit]
             MailTextData = AsciiMailSplit(workText, 0)
-            ' An empty split result returns from the whole handler, so the later files, the totals
-            ' and the event log are not reached.
+            ' An empty split result (no part to process) skips the file.
             If MailTextData = "" Then
-                Exit Sub
+                i += 1
+                GoTo nextFileCnt
             End If
             ' tmpHeader is cut again from the split text, so mode 3 stores the header of the
             ' converted message.
@@ -508,15 +511,16 @@ nextFileCnt:
             ' one before.
             Do While oDr.Read
 
-                If IsDBNull(oDr.Item("POP3Port").ToString) = True Then
+                If IsDBNull(oDr.Item("POP3Port")) = True Then
                     POP3PortNum = 110
                 Else
                     POP3PortNum = oDr.Item("POP3Port").ToString
                 End If
 
-                If IsDBNull(oDr.Item("Pop3Account").ToString) = True Then
+                If IsDBNull(oDr.Item("Pop3Account")) = True Then
                     rtnInfo(rCnt).Result = CType("アカウント名が設定されておりません。", Char())
                     rtnInfo(rCnt).rtnCode = 1002
+                    strPop3Account = ""
                 Else
                     strPop3Account = Trim(oDr.Item("Pop3Account").ToString)
                 End If
@@ -525,18 +529,20 @@ nextFileCnt:
                 Else
                     blnSslReceive = False
                 End If
-                If IsDBNull(oDr.Item("SettingName").ToString) = True Then
+                If IsDBNull(oDr.Item("SettingName")) = True Then
                     rtnInfo(rCnt).Result = CType("受信メール設定名が設定されておりません。", Char())
                     rtnInfo(rCnt).rtnCode = 1002
+                    SettingName = ""
                 Else
                     SettingName = Trim(oDr.Item("SettingName").ToString)
                 End If
                 rtnInfo(rCnt).Account = CType(Trim(oDr.Item("Pop3Account").ToString), Char())
                 rtnInfo(rCnt).subject = CType(Trim(oDr.Item("MailSubject").ToString), Char())
 
-                If IsDBNull(oDr.Item("FileName").ToString) = True Then
+                If IsDBNull(oDr.Item("FileName")) = True Then
                     rtnInfo(rCnt).Result = CType("データベースファイル名が設定されておりません。", Char())
                     rtnInfo(rCnt).rtnCode = 1002
+                    tableFileName = ""
                 Else
                     tableFileName = Trim(oDr.Item("FileName").ToString)
                 End If
@@ -544,9 +550,10 @@ nextFileCnt:
                 '#######################################################
                 '### 2011/09/15 テーブル名の設定
                 '#######################################################
-                If IsDBNull(oDr.Item("TableName").ToString) = True Then
+                If IsDBNull(oDr.Item("TableName")) = True Then
                     rtnInfo(rCnt).Result = CType("テーブル名が設定されておりません。", Char())
                     rtnInfo(rCnt).rtnCode = 1002
+                    tableName = ""
                 Else
                     tableName = Trim(oDr.Item("TableName").ToString)
                 End If
@@ -556,9 +563,10 @@ nextFileCnt:
                 Else
                     csvDefFileName = ""
                 End If
-                If IsDBNull(oDr.Item("Pop3Server").ToString) = True Then
+                If IsDBNull(oDr.Item("Pop3Server")) = True Then
                     rtnInfo(rCnt).Result = CType("受信メールサーバー名が設定されておりません。", Char())
                     rtnInfo(rCnt).rtnCode = 1002
+                    strPOP3ServerName = ""
                 Else
                     strPOP3ServerName = Trim(oDr.Item("Pop3Server").ToString)
                 End If
@@ -575,10 +583,11 @@ nextFileCnt:
                 End If
                 ' The raw TableMode column is tested here because the TableMode variable is
                 ' assigned further down and may still hold the previous rule's value.
-                If CDbl(oDr.Item("TableMode").ToString) = 3 Then
-                    If IsDBNull(oDr.Item("MessageFld").ToString) = True Then
+                If Val(oDr.Item("TableMode").ToString) = 3 Then
+                    If IsDBNull(oDr.Item("MessageFld")) = True Then
                         rtnInfo(rCnt).Result = CType("本文出力フィールド名が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        MessageFldName = ""
                     Else
                         MessageFldName = oDr.Item("MessageFld").ToString
                     End If
@@ -587,22 +596,24 @@ nextFileCnt:
                         HeaderFldName = oDr.Item("HeaderFld").ToString
                     End If
                 End If
-                If CDbl(oDr.Item("TableMode").ToString) = 4 Then
-                    If IsDBNull(oDr.Item("CollateType").ToString) = True Then
+                If Val(oDr.Item("TableMode").ToString) = 4 Then
+                    If IsDBNull(oDr.Item("CollateType")) = True Then
                         rtnInfo(rCnt).Result = CType("照合方法が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
                     Else
                         CollateType = oDr.Item("CollateType").ToString
                     End If
-                    If IsDBNull(oDr.Item("CollateFld").ToString) = True Then
+                    If IsDBNull(oDr.Item("CollateFld")) = True Then
                         rtnInfo(rCnt).Result = CType("照合対象フィールド名が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        CollateFldName = ""
                     Else
                         CollateFldName = oDr.Item("CollateFld").ToString
                     End If
-                    If IsDBNull(oDr.Item("MarkFld").ToString) = True Then
+                    If IsDBNull(oDr.Item("MarkFld")) = True Then
                         rtnInfo(rCnt).Result = CType("照合結果反映フィールド名が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        MarkFldName = ""
                     Else
                         MarkFldName = oDr.Item("MarkFld").ToString
                     End If
@@ -617,7 +628,7 @@ nextFileCnt:
                     PerSubject = 2
                 End If
 
-                If IsDBNull(oDr.Item("dbFileType").ToString) = True Then
+                If IsDBNull(oDr.Item("dbFileType")) = True Then
                     dbFileTypeFlag = 0
                 Else
                     dbFileTypeFlag = oDr.Item("dbFileType").ToString
@@ -661,8 +672,8 @@ nextFileCnt:
 
                 If oDr.Item("ContentTypeCheck") = True Then
                     TypeCheckFlag = 1
-                    If IsDBNull(oDr.Item("CharsetText").ToString) = True Then
-                        strCharset = "iso-2202-jp"
+                    If IsDBNull(oDr.Item("CharsetText")) = True Then
+                        strCharset = "iso-2022-jp"
                     Else
                         strCharset = oDr.Item("CharsetText").ToString
                     End If
@@ -709,30 +720,34 @@ nextFileCnt:
                 ' never carry over. Sub table 2 is read only when sub table 1 is on.
                 If subTableFlag = -1 Then
 
-                    If IsDBNull(oDr.Item("subExcelFileName").ToString) = True Then
+                    If IsDBNull(oDr.Item("subExcelFileName")) = True Then
                         rtnInfo(rCnt).Result = CType("定義ファイルが設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        subExcelFileName = ""
                     Else
                         subExcelFileName = Trim(oDr.Item("subExcelFileName").ToString)
                     End If
 
-                    If IsDBNull(oDr.Item("mainLinkName").ToString) = True Then
+                    If IsDBNull(oDr.Item("mainLinkName")) = True Then
                         rtnInfo(rCnt).Result = CType("リンクフィールド名が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        mainLinkName = ""
                     Else
                         mainLinkName = Trim(oDr.Item("mainLinkName").ToString)
                     End If
 
-                    If IsDBNull(oDr.Item("subTableName").ToString) = True Then
+                    If IsDBNull(oDr.Item("subTableName")) = True Then
                         rtnInfo(rCnt).Result = CType("サブテーブル名が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        subTableName = ""
                     Else
                         subTableName = Trim(oDr.Item("subTableName").ToString)
                     End If
 
-                    If IsDBNull(oDr.Item("subLinkName").ToString) = True Then
+                    If IsDBNull(oDr.Item("subLinkName")) = True Then
                         rtnInfo(rCnt).Result = CType("リンクフィールド名が設定されておりません。", Char())
                         rtnInfo(rCnt).rtnCode = 1002
+                        subLinkName = ""
                     Else
                         subLinkName = Trim(oDr.Item("subLinkName").ToString)
                     End If
@@ -744,30 +759,34 @@ nextFileCnt:
                     End If
 
                     If subTableFlag2 = -1 Then
-                        If IsDBNull(oDr.Item("subExcelFileName2").ToString) = True Then
+                        If IsDBNull(oDr.Item("subExcelFileName2")) = True Then
                             rtnInfo(rCnt).Result = CType("定義ファイルが設定されておりません。", Char())
                             rtnInfo(rCnt).rtnCode = 1002
+                            subExcelFileName2 = ""
                         Else
                             subExcelFileName2 = Trim(oDr.Item("subExcelFileName2").ToString)
                         End If
 
-                        If IsDBNull(oDr.Item("subTableName2").ToString) = True Then
+                        If IsDBNull(oDr.Item("subTableName2")) = True Then
                             rtnInfo(rCnt).Result = CType("サブテーブル名が設定されておりません。", Char())
                             rtnInfo(rCnt).rtnCode = 1002
+                            subTableName2 = ""
                         Else
                             subTableName2 = Trim(oDr.Item("subTableName2").ToString)
                         End If
 
-                        If IsDBNull(oDr.Item("subTable2LinkName").ToString) = True Then
+                        If IsDBNull(oDr.Item("subTable2LinkName")) = True Then
                             rtnInfo(rCnt).Result = CType("リンクフィールド名が設定されておりません。", Char())
                             rtnInfo(rCnt).rtnCode = 1002
+                            subTable2LinkName = ""
                         Else
                             subTable2LinkName = Trim(oDr.Item("subTable2LinkName").ToString)
                         End If
 
-                        If IsDBNull(oDr.Item("subTable1LinkName").ToString) = True Then
+                        If IsDBNull(oDr.Item("subTable1LinkName")) = True Then
                             rtnInfo(rCnt).Result = CType("リンクフィールド名が設定されておりません。", Char())
                             rtnInfo(rCnt).rtnCode = 1002
+                            subTable1LinkName = ""
                         Else
                             subTable1LinkName = Trim(oDr.Item("subTable1LinkName").ToString)
                         End If

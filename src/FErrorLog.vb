@@ -158,7 +158,8 @@ Friend Class FErrorLog
 
 	Private Sub FErrorLog_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.ResizeEnd
 
-        Call ColumnsWidthControl()
+        ' With the grid unbound (after 全て削除 or a failed load) there are no columns to size.
+        If DataGridView1.DataSource IsNot Nothing Then Call ColumnsWidthControl()
 
 	End Sub
 

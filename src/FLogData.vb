@@ -107,7 +107,8 @@ Friend Class FLogData
     End Sub
 
     Private Sub FLogData_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
-        ColumnsWidthControl()
+        ' With the grid unbound (after 全て削除 or a failed load) there are no columns to size.
+        If DataGridView1.DataSource IsNot Nothing Then ColumnsWidthControl()
     End Sub
 
     Private Sub FLogData_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged

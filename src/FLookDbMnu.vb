@@ -106,7 +106,10 @@ Friend Class FLookDbMnu
         csvStringB.Append(vbCrLf)
         For j As Integer = 0 To dtTables.Rows.Count - 1
             For k As Integer = 0 To dtTables.Columns.Count - 1
-                csvStringB.Append(dtTables.Rows(j)(k))
+                ' A value holding a comma, a quote or a line break is quoted, its quotes doubled.
+                Dim value As String = dtTables.Rows(j)(k).ToString
+                If value.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then value = """" & value.Replace("""", """""") & """"
+                csvStringB.Append(value)
                 If k < dtTables.Columns.Count - 1 Then
                     csvStringB.Append(",")
                 End If
@@ -280,7 +283,7 @@ Friend Class FLookDbMnu
                         TargetField.Items.Add(drTargetField.GetName(i))
                     Next
                 Case 10, 11
-                    cmdTargetField = New OleDbCommand("SELECT * FROM " & TargetTable.Text & "$", conTargetField)
+                    cmdTargetField = New OleDbCommand("SELECT * FROM [" & TargetTable.Text & "$]", conTargetField)
                     drTargetField = cmdTargetField.ExecuteReader()
                     For i = 0 To drTargetField.FieldCount - 1
                         TargetField.Items.Add(drTargetField.GetName(i))

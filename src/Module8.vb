@@ -55,7 +55,7 @@ Module Module8
         tmpText = LCase(OrgHeaderText)
 
         Dim slen As String = ""
-        Dim scut As String = ""
+        Dim scut As String = OrgHeaderText
         '//カット位置探し
         WLen = InStr(tmpText, vbCrLf & "content-type:") + 2
         ' WLen is InStr's 1-based hit plus 2 for the CRLF, so a value above 2 means the field was
@@ -68,8 +68,9 @@ Module Module8
         slen = ""
         ' Each search starts where the previous field was found, so boundary= and
         ' Content-Transfer-Encoding are masked only when they follow Content-Type.
-        WLen = InStr(WLen, tmpText, "boundary=")
-        If WLen > 0 Then
+        Dim BLen As Integer = InStr(WLen, tmpText, "boundary=")
+        If BLen > 0 Then
+            WLen = BLen
             slen = Mid(OrgHeaderText, WLen, 9)
             scut = Replace(scut, slen, "********=", 1, -1, CompareMethod.Binary)
         End If
@@ -77,7 +78,7 @@ Module Module8
         slen = ""
         WLen = InStr(WLen, tmpText, vbCrLf & "content-transfer-encoding:")
         If WLen > 0 Then
-            slen = Mid(OrgHeaderText, WLen, 26)
+            slen = Mid(OrgHeaderText, WLen + 2, 26)
             scut = Replace(scut, slen, "*******-********-********:", 1, -1, CompareMethod.Binary)
         End If
         ' When the text ends in a blank line, every CRLF pair in it, not only the last, collapses
@@ -160,7 +161,7 @@ Err_Renamed:
             Row(0) = tmpHeader.IndexOf(vbCrLf, s1 + 2)
             kk = tmpHeader.IndexOf("=?", s1 + 2)
             Try
-                x(0) = tmpHeader.Substring(kk, Row(0) - s1).Trim
+                x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
             Catch exx As Exception
                 x(0) = ""
             End Try
@@ -422,7 +423,7 @@ Err_Renamed:
             If Row(0) = s1 Then
                 Row(0) = tmpHeader.IndexOf(vbCrLf, s1 + 2)
                 kk = tmpHeader.IndexOf("=?", s1 + 2)
-                x(0) = tmpHeader.Substring(kk, Row(0) - s1).Trim
+                x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
             Else
                 x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
             End If
@@ -1193,9 +1194,11 @@ Err_Renamed:
         Builder.Append(vbCrLf)
         For index = 0 To tblData.Rows.Count - 1
             For cindex = 0 To tblData.Columns.Count - 1
-                ' Each field is appended as its ToString value without quotes, so a comma or line
-                ' break inside a value acts as a separator in the file. DBNull writes as empty.
-                Builder.Append(tblData.Rows(index).Item(cindex))
+                ' Each field is appended as its ToString value, DBNull as empty. A value holding a
+                ' comma, a quote or a line break is quoted, its quotes doubled.
+                Dim value As String = tblData.Rows(index).Item(cindex).ToString
+                If value.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then value = """" & value.Replace("""", """""") & """"
+                Builder.Append(value)
                 If cindex < tblData.Columns.Count - 1 Then
                     Builder.Append(",")
                 End If

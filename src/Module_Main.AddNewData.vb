@@ -215,9 +215,7 @@ Partial Module Module_Main
                             ''---------------------------------------------------------------------
                             Case OleDb.OleDbType.Char
                                 Try
-                                    ' CChar keeps only the first character, so "ABC" is stored as
-                                    ' "A".
-                                    tblRow(DBFieldName) = CChar(fieldData(i))
+                                    tblRow(DBFieldName) = fieldData(i)
                                     recCount = recCount + 1
                                 Catch ex As Exception
                                     completeJobFlag = True
@@ -424,8 +422,7 @@ Partial Module Module_Main
                             ''---------------------------------------------------------------------
                             Case OleDb.OleDbType.WChar
                                 Try
-                                    ' As with Char, only the first character is stored.
-                                    tblRow(DBFieldName) = CChar(fieldData(i))
+                                    tblRow(DBFieldName) = fieldData(i)
                                     recCount = recCount + 1
                                 Catch ex As Exception
                                     completeJobFlag = True
@@ -698,6 +695,7 @@ Partial Module Module_Main
                             cmd.ExecuteNonQuery()
                         Catch ex As Exception
                             addNewData = -202
+                            conn.Close()
                             Exit Function
                         End Try
                         If subTableFlag = -1 Then
@@ -718,6 +716,7 @@ Partial Module Module_Main
                                 rst.Close()
                             Catch ex As Exception
                                 addNewData = -108
+                                conn.Close()
                                 Exit Function
                             End Try
                         End If
@@ -746,6 +745,7 @@ Partial Module Module_Main
                             cmd.ExecuteNonQuery()
                         Catch ex As Exception
                             addNewData = -202
+                            conn.Close()
                             Exit Function
                         End Try
                         If subTableFlag = -1 Then
@@ -759,6 +759,7 @@ Partial Module Module_Main
                                 rst.Close()
                             Catch ex As Exception
                                 addNewData = -108
+                                conn.Close()
                                 Exit Function
                             End Try
                         End If
@@ -794,6 +795,7 @@ Partial Module Module_Main
                             cmd.ExecuteNonQuery()
                         Catch ex As Exception
                             addNewData = -202
+                            conn.Close()
                             Exit Function
                         End Try
                         If subTableFlag = -1 Then
@@ -807,6 +809,7 @@ Partial Module Module_Main
                                 rst.Close()
                             Catch ex As Exception
                                 addNewData = -108
+                                conn.Close()
                                 Exit Function
                             End Try
                         End If
@@ -826,10 +829,9 @@ Partial Module Module_Main
             End If
 
         Catch ex As Exception
-            ' The function result is not assigned in this Catch, so after the messages the caller
-            ' receives 0.
             MessageBox.Show(ex.ToString)
             MessageBox.Show("データの追加処理でエラーが発生しました。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            addNewData = -104
         End Try
     End Function
 

@@ -191,9 +191,7 @@ Partial Module Module_Main
                                 End If
                             Case 129 '.OleDb.OleDbType.Char
                                 Try
-                                    ' Converting to Char keeps only the first character, e.g.
-                                    ' "Yes" is stored as "Y".
-                                    nrow.Item(fldName) = CType(fieldData(fldx), Char)
+                                    nrow.Item(fldName) = fieldData(fldx)
 
 
                                     RowNum = RowNum + 1
@@ -370,7 +368,7 @@ Partial Module Module_Main
                                 End If
                             Case 130 '.OleDb.OleDbType.WChar 'no WChar for MS Access Database
                                 Try
-                                    nrow.Item(fldName) = CType(fieldData(fldx), Char)
+                                    nrow.Item(fldName) = fieldData(fldx)
 
 
                                     RowNum = RowNum + 1

@@ -42,8 +42,8 @@ Partial Module Module_Main
         Dim objMHead As System.Exception
         Dim inteResult, AddID, DelID As Short
 
-        ' An exception anywhere in this block ends the run with no message. It also skips the
-        ' MessageID saving and the summary below.
+        ' An exception anywhere in this block ends the run with -105. It also skips the MessageID
+        ' saving and the summary below.
         Try
             If System.IO.Directory.Exists(strConvertFolder) = False Then
                 ConvertMail = 100
@@ -245,8 +245,12 @@ Partial Module Module_Main
                             Start = SourceMailString.IndexOf(vbCrLf & vbCrLf)
                         End If
                     End If
-                    ' If no blank line exists even after conversion, Start is -1. Substring then
-                    ' throws and the outer Catch ends the whole run.
+                    ' A file with no blank line even after conversion is no mail to process, and
+                    ' is skipped like one.
+                    If Start = -1 Then
+                        cnt = cnt + 1
+                        GoTo Line10
+                    End If
                     tmpHeader = SourceMailString.Substring(0, Start)
                     SourceHeader = tmpHeader
 
@@ -458,6 +462,7 @@ Line10:
                 End If
             End If
         Catch ex As Exception
+            ConvertMail = -105
         End Try
 
         Exit Function

@@ -73,9 +73,10 @@ Partial Module Module_Main
                 POP3PortNum = CShort(dr("POP3Port").ToString)
             End If
 
-            If IsDBNull(dr("Pop3Account").ToString) Then
+            If IsDBNull(dr("Pop3Account")) Then
                 rtnInfo(i).Result = "アカウント名が設定されておりません。"
                 rtnInfo(i).rtnCode = 1002
+                strPop3Account = ""
             Else
                 strPop3Account = dr("Pop3Account").ToString.Trim
             End If
@@ -86,9 +87,10 @@ Partial Module Module_Main
                 blnSslReceive = False
             End If
 
-            If IsDBNull(dr("SettingName").ToString) Then
+            If IsDBNull(dr("SettingName")) Then
                 rtnInfo(i).Result = "受信メール設定名が設定されておりません。"
                 rtnInfo(i).rtnCode = 1002
+                SettingName = ""
             Else
                 SettingName = dr("SettingName").ToString.Trim
             End If
@@ -106,9 +108,10 @@ Partial Module Module_Main
             If recvMethod = 0 Then
 
                 rtnInfo(i).Account = dr("Pop3Account").ToString.Trim
-                If IsDBNull(dr("Pop3Server").ToString) Then
+                If IsDBNull(dr("Pop3Server")) Then
                     rtnInfo(i).Result = "受信メールサーバー名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    strPOP3ServerName = ""
                 Else
                     strPOP3ServerName = dr("Pop3Server").ToString.Trim
                 End If
@@ -127,10 +130,11 @@ Partial Module Module_Main
                     Apop = 0
                 End If
 
-            ElseIf (IsDBNull(dr("ConvertFolder").ToString)) Then
+            ElseIf (IsDBNull(dr("ConvertFolder"))) Then
 
                 rtnInfo(i).Result = "コンバートファイルフォルダーが設定されていません。"
                 rtnInfo(i).rtnCode = 1002
+                strConvertFolder = ""
 
             Else
 
@@ -138,16 +142,18 @@ Partial Module Module_Main
 
             End If
 
-            If IsDBNull(dr("FileName").ToString) Then
+            If IsDBNull(dr("FileName")) Then
                 rtnInfo(i).Result = "データベースファイル名が設定されておりません。"
                 rtnInfo(i).rtnCode = 1002
+                tableFileName = ""
             Else
                 tableFileName = dr("FileName").ToString.Trim
             End If
 
-            If IsDBNull(dr("TableName").ToString) Then
+            If IsDBNull(dr("TableName")) Then
                 rtnInfo(i).Result = "テーブル名が設定されておりません。"
                 rtnInfo(i).rtnCode = 1002
+                tableName = ""
             Else
                 tableName = dr("TableName").ToString.Trim
             End If
@@ -155,11 +161,12 @@ Partial Module Module_Main
             If Trim(dr("ExcelFileName").ToString).Length > 0 Then csvDefFileName = Trim(dr("ExcelFileName").ToString) Else csvDefFileName = ""
 
             ' TableMode 3 requires the body output field, while the header field is optional.
-            If dr("TableMode").ToString = 3 Then
+            If Val(dr("TableMode").ToString) = 3 Then
 
-                If IsDBNull(dr("MessageFld").ToString) Then
+                If IsDBNull(dr("MessageFld")) Then
                     rtnInfo(i).Result = "本文出力フィールド名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    MessageFldName = ""
                 Else
                     MessageFldName = dr("MessageFld").ToString
                 End If
@@ -171,7 +178,7 @@ Partial Module Module_Main
             End If
 
             ' TableMode 4 requires the collate type, the collate field and the result mark field.
-            If dr("TableMode").ToString = 4 Then
+            If Val(dr("TableMode").ToString) = 4 Then
 
                 If IsDBNull(dr("CollateType")) Then
                     rtnInfo(i).Result = "照合方法が設定されておりません。"
@@ -180,16 +187,18 @@ Partial Module Module_Main
                     CollateType = CShort(dr("CollateType").ToString)
                 End If
 
-                If IsDBNull(dr("CollateFld").ToString) Then
+                If IsDBNull(dr("CollateFld")) Then
                     rtnInfo(i).Result = "照合対象フィールド名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    CollateFldName = ""
                 Else
                     CollateFldName = dr("CollateFld").ToString
                 End If
 
-                If IsDBNull(dr("MarkFld").ToString) Then
+                If IsDBNull(dr("MarkFld")) Then
                     rtnInfo(i).Result = "照合結果反映フィールド名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    MarkFldName = ""
                 Else
                     MarkFldName = dr("MarkFld").ToString
                 End If
@@ -252,7 +261,7 @@ Partial Module Module_Main
             ' to DEFAULT_CHARASET. When the check is off, the charset is cleared.
             If dr("ContentTypeCheck") = True Then
                 TypeCheckFlag = 1
-                If IsDBNull(dr("CharsetText").ToString) Then
+                If IsDBNull(dr("CharsetText")) Then
                     strCharset = DEFAULT_CHARASET
                 Else
                     strCharset = dr("CharsetText").ToString
@@ -303,30 +312,34 @@ Partial Module Module_Main
             ' shared module variables, do not carry over.
             If subTableFlag = -1 Then
 
-                If IsDBNull(dr("subExcelFileName").ToString) Then
+                If IsDBNull(dr("subExcelFileName")) Then
                     rtnInfo(i).Result = "定義ファイルが設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    subExcelFileName = ""
                 Else
                     subExcelFileName = Trim(dr("subExcelFileName").ToString)
                 End If
 
-                If IsDBNull(dr("mainLinkName").ToString) Then
+                If IsDBNull(dr("mainLinkName")) Then
                     rtnInfo(i).Result = "リンクフィールド名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    mainLinkName = ""
                 Else
                     mainLinkName = Trim(dr("mainLinkName").ToString)
                 End If
 
-                If IsDBNull(dr("subTableName").ToString) Then
+                If IsDBNull(dr("subTableName")) Then
                     rtnInfo(i).Result = "サブテーブル名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    subTableName = ""
                 Else
                     subTableName = Trim(dr("subTableName").ToString)
                 End If
 
-                If IsDBNull(dr("subLinkName").ToString) Then
+                If IsDBNull(dr("subLinkName")) Then
                     rtnInfo(i).Result = "リンクフィールド名が設定されておりません。"
                     rtnInfo(i).rtnCode = 1002
+                    subLinkName = ""
                 Else
                     subLinkName = Trim(dr("subLinkName").ToString)
                 End If
@@ -339,31 +352,35 @@ Partial Module Module_Main
 
                 If subTableFlag2 = -1 Then
 
-                    If IsDBNull(dr("subExcelFileName2").ToString) Then
+                    If IsDBNull(dr("subExcelFileName2")) Then
                         rtnInfo(i).Result = "定義ファイルが設定されておりません。"
                         rtnInfo(i).rtnCode = 1002
+                        subExcelFileName2 = ""
                     Else
                         subExcelFileName2 = Trim(dr("subExcelFileName2").ToString)
                     End If
 
 
-                    If IsDBNull(dr("subTableName2").ToString) Then
+                    If IsDBNull(dr("subTableName2")) Then
                         rtnInfo(i).Result = "サブテーブル名が設定されておりません。"
                         rtnInfo(i).rtnCode = 1002
+                        subTableName2 = ""
                     Else
                         subTableName2 = Trim(dr("subTableName2").ToString)
                     End If
 
-                    If IsDBNull(dr("subTable2LinkName").ToString) Then
+                    If IsDBNull(dr("subTable2LinkName")) Then
                         rtnInfo(i).Result = "リンクフィールド名が設定されておりません。"
                         rtnInfo(i).rtnCode = 1002
+                        subTable2LinkName = ""
                     Else
                         subTable2LinkName = Trim(dr("subTable2LinkName").ToString)
                     End If
 
-                    If IsDBNull(dr("subTable1LinkName").ToString) Then
+                    If IsDBNull(dr("subTable1LinkName")) Then
                         rtnInfo(i).Result = "リンクフィールド名が設定されておりません。"
                         rtnInfo(i).rtnCode = 1002
+                        subTable1LinkName = ""
                     Else
                         subTable1LinkName = Trim(dr("subTable1LinkName").ToString)
                     End If

@@ -41,11 +41,11 @@ Partial Module Module_Main
         Do While tmpBoundaryPos < RecvBufLen
             'テキストデータの抽出
             'RFC1521未対応サーバの存在の為に[tmpBoundaryPos + Len(tmpBoundary) + 1]の記述をやめる
-            tmpBoundaryPos = InStr(RecvBufText, vbCrLf & "--" & strBoundary) + strBoundary.Length + 6
+            tmpBoundaryPos = InStr(tmpBoundaryPos, RecvBufText, vbCrLf & "--" & strBoundary) + strBoundary.Length + 6
             tmpROpos = InStr(tmpBoundaryPos, InStr1, vbCrLf & vbCrLf)       'ヘッダーの開始位置
             ' The part counts as text/plain when that header match lies before the blank line that
             ' ends this part's header.
-            If tmpROpos > InStr(tmpBoundaryPos, InStr1, "content-type: text/plain") Then
+            If InStr(tmpBoundaryPos, InStr1, "content-type: text/plain") > 0 And tmpROpos > InStr(tmpBoundaryPos, InStr1, "content-type: text/plain") Then
                 'プレーンテキストブロックの検出
                 tmpBoundaryAsciiOp = InStr(tmpBoundaryPos, RecvBufText, vbCrLf & "--" & strBoundary) + 2
                 TextPlainPart = Mid(RecvBufText, tmpBoundaryPos, tmpBoundaryAsciiOp - tmpBoundaryPos)
@@ -68,7 +68,8 @@ Partial Module Module_Main
             End If
             'オフセット設定
             '              RFC1521未対応サーバの存在の為に[tmpBoundaryAsciiOp + Len(tmpBoundary) + 1]の記述をやめる
-            tmpBoundaryPos = tmpBoundaryAsciiOp + strBoundary.Length + 6
+            ' The next search starts at the delimiter that ends this part.
+            tmpBoundaryPos = InStr(tmpBoundaryPos, RecvBufText, vbCrLf & "--" & strBoundary)
         Loop
         ' The three header globals are overwritten only when a text part was found. Otherwise they
         ' keep earlier values.
@@ -403,6 +404,7 @@ CharsetError:
                     Exit Do
                 End If
                 If _stream.CanRead = False Then Exit Do
+                If _recMsg = "" Then Exit Do
             Loop
             If _recMsg.StartsWith("-ERR") Then               '.までで終わってる問題切り分けなので(2018.5.10)
                 SendData("QUIT" & vbCrLf)
@@ -511,6 +513,7 @@ CharsetError:
                     Exit Do
                 End If
                 If _stream.CanRead = False Then Exit Do
+                If _recMsg = "" Then Exit Do
             Loop
             If _recMsg.StartsWith("-ERR") Then               '.までで終わってる問題切り分けなので(2018.5.10)
                 stMessage = "QUIT" & vbCrLf

@@ -23,7 +23,7 @@ Partial Module Module_Main
     Public Const MAIL_SVR_FILE_NAME As String = "bppRule.nbs"
     Public Const LOG_FILE_NAME As String = "bppLog.nbs"
     Public Const SYS_FILE_NAME As String = "bpReg.nbs"
-    Public Const DEFAULT_CHARASET As String = "iso-2202-jp"
+    Public Const DEFAULT_CHARASET As String = "iso-2022-jp"
     Public Const REGPASS As String = "<REGISTRY_DB_PASSWORD>" 'アクセスパスワード
     ''' <summary>
     ''' Same file name as SYS_FILE_NAME.

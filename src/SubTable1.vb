@@ -686,7 +686,7 @@ getSubExcelFieldName_err:
                                 End If
                             Case 129   ' 文字
                                 Try
-                                    workRow.Item(fieldName) = CChar(subfieldData(i))
+                                    workRow.Item(fieldName) = subfieldData(i)
                                 Catch ex As Exception
                                     errFlag = True
                                 End Try
@@ -813,7 +813,7 @@ getSubExcelFieldName_err:
                                 End If
                             Case 130
                                 Try
-                                    workRow.Item(fieldName) = CChar(subfieldData(i))
+                                    workRow.Item(fieldName) = subfieldData(i)
                                 Catch ex As Exception
                                     errFlag = True
                                 End Try

@@ -748,8 +748,7 @@ getSubExcelFieldName2Exit:
                             Case 129
 
                                 Try
-                                    ' CChar keeps only the first character of the text.
-                                    tmpCol(ColName) = CChar(subfieldData2(tmpI1))
+                                    tmpCol(ColName) = subfieldData2(tmpI1)
                                 Catch ex As Exception
                                     isReadOnly = True
                                 End Try
@@ -907,7 +906,7 @@ getSubExcelFieldName2Exit:
                             Case 130
 
                                 Try
-                                    tmpCol(ColName) = CChar(subfieldData2(tmpI1))
+                                    tmpCol(ColName) = subfieldData2(tmpI1)
                                 Catch ex As Exception
                                     isReadOnly = True
                                 End Try

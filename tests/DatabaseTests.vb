@@ -26,7 +26,7 @@ Public Class DatabaseTests
     Private Function Rule(ParamArray pairs() As String) As String
         CryptFlag = "Pass"
         Cryptogram.Encrypt("secret")
-        Dim r As New Dictionary(Of String, Object) From {{"SettingName", "r" & mailNo}, {"ReceiveMethod", 1}, {"ConvertFolder", box},
+        Dim r As New Dictionary(Of String, Object) From {{"SettingName", "r" & mailNo}, {"ReceiveMethod", 1}, {"ConvertFolder", box}, {"Pop3Server", ""}, {"Pop3Account", ""},
             {"Validity", 1}, {"TableMode", 1}, {"Separator", 1}, {"FileName", target}, {"TableName", "orders"}, {"SubjectMode", 2},
             {"dbFileType", 0}, {"dbUserID", "garteren"}, {"dbPassword", CryptPasswd}}
         For Each p As String In pairs
@@ -54,7 +54,7 @@ Public Class DatabaseTests
 
     ' New mail only: a second run over the same files takes none (Message-ID); delete: the
     ' processed .eml files go, other files stay; each mail has its receive log row. One file is
-    ' Shift_JIS.
+    ' Shift_JIS. A file with no blank line is skipped and stays.
     <Fact>
     Public Sub FolderOfEmlFilesNewOnlyThenDeleted()
         Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, name TEXT(50), qty LONG)")
@@ -62,6 +62,7 @@ Public Class DatabaseTests
         Dim a As String = Eml("name:山田" & vbLf & "qty:3")
         Dim b As String = Eml("name:鈴木" & vbLf & "qty:5", charset:="shift_jis")
         File.WriteAllText(Path.Combine(box, "note.txt"), "not a mail")
+        File.WriteAllText(Path.Combine(box, "head.eml"), "From: x@example.jp" & vbCrLf & "Subject: no body" & vbCrLf)
         Receive()
         Receive()
         Assert.Equal({"山田|3", "鈴木|5"}, Sql(target, "SELECT name, qty FROM orders").Select(Function(r) r(0) & "|" & r(1)).OrderBy(Function(x) x, StringComparer.Ordinal))
@@ -69,7 +70,7 @@ Public Class DatabaseTests
         Sql(defNbitFile, "UPDATE ConnectRule SET NewMsgOnly = 0, MailDelete = 1 WHERE SettingName = ?", ruleName)
         Receive()
         Assert.Equal({"2通正常処理。", "選択したフォルダにメールがありません。", "2通正常処理。"}, Results())
-        Assert.Equal({"note.txt"}, Directory.GetFiles(box).Select(Function(f) Path.GetFileName(f)))
+        Assert.Equal({"head.eml", "note.txt"}, Directory.GetFiles(box).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n))
     End Sub
 
     ' A missing folder stops the run with its message; a folder whose only mail fails says so.

@@ -48,9 +48,10 @@ Public Class ReceiveTests
 
     ' Puts a mail into the mailbox: From and Subject as ISO-2022-JP encoded words, the body in
     ' the charset and transfer encoding given ("7bit" ISO-2022-JP, "8bit" Shift_JIS or UTF-8,
-    ' "base64", "quoted-printable"), or a whole body part when contentType is multipart.
+    ' "base64", "quoted-printable"), or a whole body part when contentType is multipart. Folded
+    ' puts From's and Subject's values on the next line.
     Private Shared Sub Put(body As String, Optional charset As String = "ISO-2022-JP", Optional cte As String = "7bit",
-                           Optional contentType As String = "text/plain", Optional dateText As String = Nothing)
+                           Optional contentType As String = "text/plain", Optional dateText As String = Nothing, Optional folded As Boolean = False)
         Dim enc As Text.Encoding = If(charset = "ISO-2022-JP", Jis, If(charset = "Shift_JIS", Sjis, Utf8))
         Dim bytes As Byte() = enc.GetBytes(body.Replace(vbLf, vbCrLf))
         Dim text As String
@@ -67,6 +68,7 @@ Public Class ReceiveTests
             "Message-ID: <" & Guid.NewGuid().ToString("N") & "@example.jp>" & vbCrLf & "MIME-Version: 1.0" & vbCrLf &
             If(contentType.StartsWith("multipart"), "Content-Type: " & contentType & vbCrLf & vbCrLf & body,
                "Content-Type: " & contentType & "; charset=" & charset & vbCrLf & "Content-Transfer-Encoding: " & cte & vbCrLf & vbCrLf & text)
+        If folded Then head = head.Replace("From: ", "From:" & vbCrLf & " ").Replace("Subject: ", "Subject:" & vbCrLf & " ")
         mailNo += 1
         Dim name As String = Path.Combine(Box, "Maildir", "new", DateTime.UtcNow.Ticks & "." & mailNo.ToString("D6") & ".rcv")
         File.WriteAllBytes(name, Raw.GetBytes(head))
@@ -109,8 +111,9 @@ Public Class ReceiveTests
         Put(alt, contentType:="multipart/alternative; boundary=""b3""")
         Put("--b4" & vbCrLf & "Content-Type: multipart/alternative; boundary=""b3""" & vbCrLf & vbCrLf & alt & "--b4--" & vbCrLf, contentType:="multipart/mixed; boundary=""b4""")
         Put("  氏名:字下げ 太郎")                                            ' an indented label
+        Put("氏名:折り返し 太郎", folded:=True)
         Receive()
-        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎", "折り返し 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.All(Rows("orders", "Subject, [From]"), Sub(r) Assert.Equal("注文です|山田<yamada@example.jp>", String.Join("|", r)))
     End Sub
 

@@ -33,7 +33,7 @@ Public Class ViewerTests
         Next
         Dim now As String = Date.Now.ToString("yyyy\/MM\/dd HH:mm:ss"), old As String = Date.Now.AddDays(-40).ToString("yyyy\/MM\/dd HH:mm:ss")
         Sql(eventLogFileName, "INSERT INTO eventLog ([DATE], account, Result, subject, rtnOK, rtnNG, delOK, delNG) VALUES (?, 'a@127.0.0.1', '受信処理を開始しました。', '注文', 0, 0, 0, 0), (?, 'a@127.0.0.1', '2件のメールを取り込みました。', '注文', 2, 0, 0, 0)", old, now)
-        Sql(logFileName, "INSERT INTO errorLog (ErrorCode, [Date], Subject, [From], [To], Header, Body) VALUES (-104, ?, '古い注文', 'a@example.jp', 'shop@example.jp', 'Subject: 古い注文', '古い本文'), (-111, ?, '問合せ', 'c@example.jp', 'shop@example.jp', 'Subject: 問合せ', '本文です')", old, now)
+        Sql(logFileName, "INSERT INTO errorLog (ErrorCode, [Date], Subject, [From], [To], Header, Body) VALUES (-104, ?, '古い注文', 'a@example.jp', 'shop@example.jp', 'Subject: 古い注文', ?), (-111, ?, '問合せ', 'c@example.jp', 'shop@example.jp', 'Subject: 問合せ', '本文です')", old, "古い""本文""" & vbCrLf & "2行目, 終わり", now)
         ' HeaderDate as a receive writes it: the date in the current culture's text.
         Sql(logFileName, "INSERT INTO receiveLog (MailNo, ErrorCode, HeaderFrom, HeaderSubject, HeaderDate, MailSize) VALUES (1, '0', 'a@example.jp', '古い注文', ?, 100), (2, '0', 'b@example.jp', '注文', ?, 200), (3, '-201', 'c@example.jp', '新しい注文', ?, 300)",
             CStr(Date.Now.AddDays(-40)), CStr(Date.Now.AddDays(-10)), CStr(Date.Now))
@@ -107,6 +107,11 @@ Public Class ViewerTests
 
     Private Shared Sub Pick(grid As DataGridView, row As Integer)
         grid.CurrentCell = grid.Rows(row).Cells(0)
+    End Sub
+
+    ' The end of a user's resize of the window.
+    Private Shared Sub ResizeEnd(f As Form)
+        GetType(Form).GetMethod("OnResizeEnd", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
     End Sub
 
     Private Shared Function Column(grid As DataGridView, name As String) As String()
@@ -203,9 +208,10 @@ Public Class ViewerTests
     <Fact>
     Public Sub CsvExportWritesTheTableInShiftJis()
         Dim file As String = Path.Combine(dir, "orders.csv")
+        Sql(book, "INSERT INTO [Sheet1$] VALUES ('渡辺, 次郎', 'w@example.jp')")
         Dim m As FLookDbMnu = Menu("Excel注文", "Sheet1", "")
         Assert.Equal({"エクスポートが終了しました。"}, Answering(Sub() Saving(file, Sub() m.CsvExport.PerformClick())))
-        Assert.Equal("Name,Mail" & vbCrLf & " 高橋 ,t@example.jp" & vbCrLf, IO.File.ReadAllText(file, Text.Encoding.GetEncoding("shift_jis")))
+        Assert.Equal("Name,Mail" & vbCrLf & " 高橋 ,t@example.jp" & vbCrLf & """渡辺, 次郎"",w@example.jp" & vbCrLf, IO.File.ReadAllText(file, Text.Encoding.GetEncoding("shift_jis")))
     End Sub
 
     <Theory>
@@ -249,6 +255,7 @@ Public Class ViewerTests
             Answering(Sub() f.mnuDelete.PerformClick())
             Assert.Equal({"受信処理を開始しました。"}, Column(f.DataGridView1, "Result"))
             Assert.Equal({"イベントログを全て削除しますがよろしいですか？", "イベントログを全て削除しました。"}, Answering(Sub() f.mnuAllDel.PerformClick()))
+            ResizeEnd(f)
         End Using
         Assert.Empty(Sql(eventLogFileName, "SELECT ID FROM eventLog"))
     End Sub
@@ -267,6 +274,7 @@ Public Class ViewerTests
             Assert.Equal({"古い注文"}, Column(f.DataGridView1, "Subject"))
             Assert.Equal({"古い注文"}, Sql(logFileName, "SELECT Subject FROM errorLog").Select(Function(r) r(0)))
             Answering(Sub() f.mnuAllDel.PerformClick())
+            ResizeEnd(f)
         End Using
         Assert.Empty(Sql(logFileName, "SELECT ID FROM errorLog"))
     End Sub
@@ -314,6 +322,8 @@ Public Class ViewerTests
                 Assert.NotEmpty(shown)
             End Using
         Next
+        ' A value with quotes, a comma and a line break is one quoted field.
+        Assert.Contains(",""古い""""本文""""" & vbCrLf & "2行目, 終わり""" & vbCrLf, IO.File.ReadAllText(Path.Combine(dir, "errorlog.csv"), Text.Encoding.GetEncoding("shift_jis")))
     End Sub
 
     <Fact>

@@ -570,7 +570,7 @@ Err_Renamed:
         If Row(0) = s1 Then
             Row(0) = tmpHeader.IndexOf(vbCrLf, s1 + 2)
             kk = tmpHeader.IndexOf("=?", s1 + 2)
-            x(0) = tmpHeader.Substring(kk, Row(0) - s1).Trim
+            x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
         Else
             x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
         End If
@@ -707,7 +707,7 @@ Err_Renamed:
         If Row(0) = s1 Then
             Row(0) = tmpHeader.IndexOf(vbCrLf, s1 + 2)
             kk = tmpHeader.IndexOf("=?", s1 + 2)
-            x(0) = tmpHeader.Substring(kk, Row(0) - s1).Trim
+            x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
         Else
             x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
         End If

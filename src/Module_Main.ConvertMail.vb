@@ -736,7 +736,8 @@ Line10:
                     result = result.Substring(0, result.Length - 1)
                 End If
                 ' The text after the outer header is searched first for the transfer encoding and
-                ' charset. The whole result is the fallback.
+                ' charset. The whole result is the fallback, also when that search found no charset
+                ' and gave the rule's charset for mails that name none.
                 Dim tmpHead As String = result.Substring(HeaderLen)
 
                 Dim head_Low As String = tmpHead.ToLower
@@ -745,7 +746,7 @@ Line10:
                 If strTransferEncoding = "unknown" Then
                     strTransferEncoding = getTransferEncoding(result, result.ToLower)
                 End If
-                If strHeaderChar = "" Then
+                If strHeaderChar = "" Or strHeaderChar = strCharset Then
                     strHeaderChar = getCharset(result, result.ToLower)
                 End If
                 ' 8bit matches none of the branches below, so a UTF-8 body marked 7bit is returned

@@ -47,12 +47,12 @@ Public Class ReceiveTests
     End Function
 
     ' Puts a mail into the mailbox: From and Subject as ISO-2022-JP encoded words, the body in
-    ' the charset and transfer encoding given ("7bit" ISO-2022-JP, "8bit" Shift_JIS or UTF-8,
+    ' the charset and transfer encoding given ("7bit" ISO-2022-JP, also when charset is "" and none is named, "8bit" Shift_JIS or UTF-8,
     ' "base64", "quoted-printable"), or a whole body part when contentType is multipart. Folded
     ' puts the values of From, Subject and To (then with a name, 受付) on the next line.
     Private Shared Sub Put(body As String, Optional charset As String = "ISO-2022-JP", Optional cte As String = "7bit",
                            Optional contentType As String = "text/plain", Optional dateText As String = Nothing, Optional folded As Boolean = False)
-        Dim enc As Text.Encoding = If(charset = "ISO-2022-JP", Jis, If(charset = "Shift_JIS", Sjis, Utf8))
+        Dim enc As Text.Encoding = If(charset = "ISO-2022-JP" Or charset = "", Jis, If(charset = "Shift_JIS", Sjis, Utf8))
         Dim bytes As Byte() = enc.GetBytes(body.Replace(vbLf, vbCrLf))
         Dim text As String
         If cte = "base64" Then
@@ -67,7 +67,7 @@ Public Class ReceiveTests
             "Date: " & If(dateText, Now.ToString("ddd, dd MMM yyyy HH:mm:ss +0900", Globalization.CultureInfo.InvariantCulture)) & vbCrLf &
             "Message-ID: <" & Guid.NewGuid().ToString("N") & "@example.jp>" & vbCrLf & "MIME-Version: 1.0" & vbCrLf &
             If(contentType.StartsWith("multipart"), "Content-Type: " & contentType & vbCrLf & vbCrLf & body,
-               "Content-Type: " & contentType & "; charset=" & charset & vbCrLf & "Content-Transfer-Encoding: " & cte & vbCrLf & vbCrLf & text)
+               "Content-Type: " & contentType & If(charset = "", "", "; charset=" & charset) & vbCrLf & "Content-Transfer-Encoding: " & cte & vbCrLf & vbCrLf & text)
         If folded Then head = head.Replace("From: ", "From:" & vbCrLf & " ").Replace("Subject: ", "Subject:" & vbCrLf & " ").Replace("To: ", "To:" & vbCrLf & " =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("受付")) & "?= ")
         mailNo += 1
         Dim name As String = Path.Combine(Box, "Maildir", "new", DateTime.UtcNow.Ticks & "." & mailNo.ToString("D6") & ".rcv")
@@ -96,7 +96,7 @@ Public Class ReceiveTests
     <Fact>
     Public Sub JapaneseMailInEachCharsetAndTransferEncoding()
         Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255), Subject TEXT(255), [From] TEXT(255), [To] TEXT(255))")
-        Rule()
+        Rule("ContentTypeCheck=1")                                           ' no CharsetText: ISO-2022-JP where a mail names none
         Put("氏名:ジス 太郎")
         Put("氏名:シフトジス 太郎", "Shift_JIS", "8bit")
         Put("氏名:ユーティーエフ 太郎", "UTF-8", "8bit")
@@ -112,10 +112,11 @@ Public Class ReceiveTests
         Put("--b4" & vbCrLf & "Content-Type: multipart/alternative; boundary=""b3""" & vbCrLf & vbCrLf & alt & "--b4--" & vbCrLf, contentType:="multipart/mixed; boundary=""b4""")
         Put("  氏名:字下げ 太郎")                                            ' an indented label
         Put("氏名:折り返し 太郎", folded:=True)
+        Put("氏名:既定 太郎", charset:="")
         Receive()
-        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎", "折り返し 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎", "折り返し 太郎", "既定 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.All(Rows("orders", "Subject, [From]"), Sub(r) Assert.Equal("注文です|山田<yamada@example.jp>", String.Join("|", r)))
-        Assert.Equal("受付receive@example.jp", Rows("orders", "[To]").Last()(0))
+        Assert.Equal("受付receive@example.jp", Rows("orders", "[To]")(10)(0))
     End Sub
 
     <Fact>

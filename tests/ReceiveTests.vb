@@ -323,6 +323,18 @@ Public Class ReceiveTests
         Assert.Contains("Subject: Error notification by CalvibexPRO", sent.Substring(sent.IndexOf("To: " & admin)))
     End Sub
 
+    ' A rule saved with no TableMode stores nothing, and the next rule still runs.
+    <Fact>
+    Public Sub RuleWithoutTableModeLeavesTheNextRuleRunning()
+        Sql(target, "CREATE TABLE orders (ID INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255))")
+        Rule("TableMode=")
+        Rule()
+        Put("氏名:空")
+        Assert.Empty(Answering(Sub() Receive()))
+        Assert.Equal("1通正常処理。", Sql(eventLogFileName, "SELECT Result FROM eventLog ORDER BY ID").Last()(0))
+        Assert.Equal("空", Rows("orders", "氏名").Single()(0))
+    End Sub
+
     ' The result list: one row per mail; the ID and Size columns sort as numbers, the others as text.
     <Fact>
     Public Sub ResultListSortsByEachColumn()

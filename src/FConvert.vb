@@ -673,7 +673,7 @@ nextFileCnt:
                 If oDr.Item("ContentTypeCheck") = True Then
                     TypeCheckFlag = 1
                     If IsDBNull(oDr.Item("CharsetText")) = True Then
-                        strCharset = "iso-2022-jp"
+                        strCharset = DEFAULT_CHARASET
                     Else
                         strCharset = oDr.Item("CharsetText").ToString
                     End If

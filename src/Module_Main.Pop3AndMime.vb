@@ -16,6 +16,7 @@ Partial Module Module_Main
         On Error GoTo PlainError
         Dim tmpText As String
         Dim tmpROpos As Integer
+        Dim tmpPlainPos As Integer
         Dim tmpBoundaryAsciiOp As Integer
         Dim tmpBoundaryAsciiCl As Integer
         Dim tmpBoundaryPos As Integer
@@ -43,9 +44,10 @@ Partial Module Module_Main
             'RFC1521未対応サーバの存在の為に[tmpBoundaryPos + Len(tmpBoundary) + 1]の記述をやめる
             tmpBoundaryPos = InStr(tmpBoundaryPos, RecvBufText, vbCrLf & "--" & strBoundary) + strBoundary.Length + 6
             tmpROpos = InStr(tmpBoundaryPos, InStr1, vbCrLf & vbCrLf)       'ヘッダーの開始位置
-            ' The part counts as text/plain when that header match lies before the blank line that
+            tmpPlainPos = InStr(tmpBoundaryPos, InStr1, "content-type: text/plain")
+            ' The part counts as text/plain when that header is found before the blank line that
             ' ends this part's header.
-            If InStr(tmpBoundaryPos, InStr1, "content-type: text/plain") > 0 And tmpROpos > InStr(tmpBoundaryPos, InStr1, "content-type: text/plain") Then
+            If tmpPlainPos > 0 And tmpROpos > tmpPlainPos Then
                 'プレーンテキストブロックの検出
                 tmpBoundaryAsciiOp = InStr(tmpBoundaryPos, RecvBufText, vbCrLf & "--" & strBoundary) + 2
                 TextPlainPart = Mid(RecvBufText, tmpBoundaryPos, tmpBoundaryAsciiOp - tmpBoundaryPos)

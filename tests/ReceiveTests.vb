@@ -47,9 +47,10 @@ Public Class ReceiveTests
     End Function
 
     ' Puts a mail into the mailbox: From and Subject as ISO-2022-JP encoded words, the body in
-    ' the charset and transfer encoding given ("7bit" ISO-2022-JP, also when charset is "" and none is named, "8bit" Shift_JIS or UTF-8,
-    ' "base64", "quoted-printable"), or a whole body part when contentType is multipart. Folded
-    ' puts the values of From, Subject and To (then with a name, 受付) on the next line.
+    ' the charset and transfer encoding given ("7bit" ISO-2022-JP, "8bit" Shift_JIS or UTF-8,
+    ' "base64", "quoted-printable"; charset "" names none and writes ISO-2022-JP), or a whole
+    ' body part when contentType is multipart. Folded puts the values of From, Subject and To
+    ' (then with a name, 受付) on the next line.
     Private Shared Sub Put(body As String, Optional charset As String = "ISO-2022-JP", Optional cte As String = "7bit",
                            Optional contentType As String = "text/plain", Optional dateText As String = Nothing, Optional folded As Boolean = False)
         Dim enc As Text.Encoding = If(charset = "ISO-2022-JP" Or charset = "", Jis, If(charset = "Shift_JIS", Sjis, Utf8))

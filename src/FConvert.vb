@@ -182,9 +182,10 @@ Public Class FConvert
         Dim FileComboText As String
         Dim AddStatus As Short
         ' setRuleValue must run before any use of tableName, dbFileTypeFlag, TableMode or the
-        ' sub-table names below, because it fills all of them. Its result only seeds TextStatus,
-        ' which each file then overwrites.
+        ' sub-table names below, because it fills all of them. A rule that could not be read
+        ' stops here. Otherwise its result only seeds TextStatus, which each file then overwrites.
         Dim TextStatus As Short = setRuleValue()
+        If TextStatus < 0 Then Exit Sub
         Dim rMailAddress As String
         Dim rCnt As Integer
         Dim fileLength As Long
@@ -236,12 +237,14 @@ Public Class FConvert
                         lngSubLinkNumMax = SubTable1.SubLinkNumMax(RTrim(ServerName), RTrim(tableFileName), RTrim(subTableName))
                         If lngSubLinkNumMax < 0 Then
                             MessageBox.Show("処理を中止します。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Exit Sub
                         End If
 
                     Case 20, 21, 30, 40
                         lngSubLinkNumMax = SubTable1.SubLinkNumMax(RTrim(ServerName), RTrim(DatabaseName), RTrim(subTableName))
                         If lngSubLinkNumMax < 0 Then
                             MessageBox.Show("処理を中止します。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            Exit Sub
                         End If
                 End Select
 
@@ -264,10 +267,12 @@ Public Class FConvert
                         Case 0, 1, 10, 11
                             If SubTable2.getSubFieldName2(RTrim(ServerName), RTrim(tableFileName), RTrim(subTableName2)) < 0 Then
                                 MessageBox.Show("処理を中止します。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                Exit Sub
                             End If
                         Case 20, 21, 30, 40
                             If SubTable2.getSubFieldName2(RTrim(ServerName), RTrim(DatabaseName), RTrim(subTableName2)) < 0 Then
                                 MessageBox.Show("処理を中止します。", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                Exit Sub
                             End If
                     End Select
 
@@ -481,7 +486,7 @@ nextFileCnt:
     ''' <summary>
     ''' Loads the ConnectRule row named in TargetSetting into module-level settings and resets
     ''' rtnInfo to one entry. Setting problems are recorded as rtnCode 1002 with a message and do
-    ''' not raise. Nothing is assigned to the function name, so it always returns 0.
+    ''' not raise. It returns 0, or -1 when the rule could not be read.
     ''' </summary>
     Public Function setRuleValue() As Short
         Dim objConn As New OleDb.OleDbConnection
@@ -879,9 +884,9 @@ nextFileCnt:
             oDr.Close()
 
         Catch ex As Exception
-            ' Any failure while reading the rule ends here. Settings read before the failure stay
-            ' in place.
+            ' Any failure while reading the rule ends here, and the conversion does not start.
             MessageBox.Show("bppRule.nbsが存在しないためプログラムを起動できません。(3)", _AssemblyName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            setRuleValue = -1
 
         Finally
             If objConn IsNot Nothing Then

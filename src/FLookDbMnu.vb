@@ -446,6 +446,7 @@ Friend Class FLookDbMnu
             End Select
 
         Catch EX As Exception
+            Exit Sub
         Finally
             If cn IsNot Nothing Then
                 cn.Close()

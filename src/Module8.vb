@@ -155,8 +155,8 @@ Err_Renamed:
             x(0) = tmpHeader.Substring(s1).Trim
         End If
 
-        ' An empty first line means the value starts on the next, folded line. kk marks its first
-        ' encoded word.
+        ' An empty first line means the value starts on the next, folded line. kk marks the first
+        ' encoded word of the value, on either line.
         If Row(0) = s1 Then
             Row(0) = tmpHeader.IndexOf(vbCrLf, s1 + 2)
             kk = tmpHeader.IndexOf("=?", s1 + 2)
@@ -167,6 +167,7 @@ Err_Renamed:
             End Try
         Else
             x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
+            kk = tmpHeader.IndexOf("=?", s1)
         End If
 
         'iso-2022-jp-2 -> iso-2022-jp
@@ -242,8 +243,8 @@ Err_Renamed:
                 x(br) = buf.Replace(vbCrLf, "")
             ElseIf j >= 0 Then
                 ' Only the first Q-encoded word on the line is decoded. Text around it is not
-                ' added.
-                buf += DecodeQPCharset(x(br).Substring(j + cslen, x(br).IndexOf("?=", j + cslen) - (j + cslen)), ccode)
+                ' added. An underscore in a Q word stands for a space.
+                buf += DecodeQPCharset(x(br).Substring(j + cslen, x(br).IndexOf("?=", j + cslen) - (j + cslen)).Replace("_", " "), ccode)
                 x(br) = buf.Replace(vbCrLf, "")
             Else
                 'jis対処 2011/07/24
@@ -426,6 +427,7 @@ Err_Renamed:
                 x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
             Else
                 x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
+                kk = tmpHeader.IndexOf("=?", s1)
             End If
 
             'iso-2022-jp-2 -> iso-2022-jp
@@ -483,7 +485,7 @@ Err_Renamed:
                     Loop
                     x(br) = buf.Replace(vbCrLf, "")
                 ElseIf lengs >= 0 Then
-                    buf += DecodeQPCharset(x(br).Substring(lengs + cslen, x(br).IndexOf("?=", lengs + cslen) - (lengs + cslen)), ccode)
+                    buf += DecodeQPCharset(x(br).Substring(lengs + cslen, x(br).IndexOf("?=", lengs + cslen) - (lengs + cslen)).Replace("_", " "), ccode)
                     x(br) = buf.Replace(vbCrLf, "")
                 Else
                     'jis対処 2011/07/24
@@ -573,6 +575,7 @@ Err_Renamed:
             x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
         Else
             x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
+            kk = tmpHeader.IndexOf("=?", s1)
         End If
 
         'iso-2022-jp-2 -> iso-2022-jp
@@ -630,7 +633,7 @@ Err_Renamed:
                 Loop
                 x(br) = buf.Replace(vbCrLf, "")
             ElseIf lengs >= 0 Then
-                buf += DecodeQPCharset(x(br).Substring(lengs + cslen, x(br).IndexOf("?=", lengs + cslen) - (lengs + cslen)), ccode)
+                buf += DecodeQPCharset(x(br).Substring(lengs + cslen, x(br).IndexOf("?=", lengs + cslen) - (lengs + cslen)).Replace("_", " "), ccode)
                 x(br) = buf.Replace(vbCrLf, "")
             Else
                 'jis対処 2011/07/24
@@ -710,6 +713,7 @@ Err_Renamed:
             x(0) = tmpHeader.Substring(kk, Row(0) - kk).Trim
         Else
             x(0) = tmpHeader.Substring(s1, Row(0) - s1).Trim
+            kk = tmpHeader.IndexOf("=?", s1)
         End If
 
         'iso-2022-jp-2 -> iso-2022-jp
@@ -767,7 +771,7 @@ Err_Renamed:
                 Loop
                 x(br) = buf.Replace(vbCrLf, "")
             ElseIf lengs >= 0 Then
-                buf += DecodeQPCharset(x(br).Substring(lengs + cslen, x(br).IndexOf("?=", lengs + cslen) - (lengs + cslen)), ccode)
+                buf += DecodeQPCharset(x(br).Substring(lengs + cslen, x(br).IndexOf("?=", lengs + cslen) - (lengs + cslen)).Replace("_", " "), ccode)
                 x(br) = buf.Replace(vbCrLf, "")
             Else
                 'jis対処 2011/07/24
@@ -873,6 +877,7 @@ Err_Renamed:
             Select Case Mid(srcStr, j, 1)
                 Case "="
                     j = wLen
+                    GoTo Skip1
                 Case "A" To "Z"
                     pc = Asc(Mid(srcStr, j, 1)) - 65
                 Case "a" To "z"
@@ -891,11 +896,11 @@ Err_Renamed:
                 rcv = (rcv * 64) Or pc
                 numic = numic - 6
             Else
-                sj = ((rcv * (2 ^ numic) Or (pc \ (2 ^ (6 - numic)))) And 63) And 255
+                sj = (rcv * (2 ^ numic) Or (pc \ (2 ^ (6 - numic)))) And 255
                 numic = numic + 2
                 rcv = pc
                 ' A byte of 128 or more is held in hb1 and joined with the next byte into one
-                ' double-byte code for Chr.
+                ' double-byte code for Chr, which is appended once both are read.
                 If hb1 = 0 Then
                     If sj >= 128 Then
                         hb1 = sj
@@ -904,7 +909,7 @@ Err_Renamed:
                     sj = (hb1 * 256) Or sj
                     hb1 = 0
                 End If
-                UnBase64 = UnBase64 & Chr(sj)
+                If hb1 = 0 Then UnBase64 = UnBase64 & Chr(sj)
             End If
 Skip1:
         Next j

@@ -690,7 +690,7 @@ Partial Module Module_Main
                 '“．”印は“　”と同じに
 
                 '文字コードが同じ
-                tmpStr2 = tmpStr2 & DecodeQPCharset(tmpString(i).Substring(k3 + i2, tmpString(i).IndexOf("?=", k3 + i2) - (k3 + i2)), codePageStr)
+                tmpStr2 = tmpStr2 & DecodeQPCharset(tmpString(i).Substring(k3 + i2, tmpString(i).IndexOf("?=", k3 + i2) - (k3 + i2)).Replace("_", " "), codePageStr)
                 ' Only the first Q-encoded word on the line is decoded.
                 tmpString(i) = tmpStr2.Replace(vbCrLf, "")
             Else 'エンコードされていない、日本語がある場合を追加20040302, Ascii文字のみ。

@@ -613,7 +613,7 @@ Line10:
                                 BodyStrL = tmpPart2(0).Substring(tmpPart2(0).IndexOf(vbCrLf & vbCrLf) + 4)
                                 result = HeaderStr & tmpPart2(0)
                             Else
-                                tmpPart2(1) = PartExtract(Part(Cnt), bound, tmpPart2(0).Length)
+                                tmpPart2(1) = PartExtract(Part(Cnt), tmpBound2, tmpPart2(0).Length)
                                 If getContentType(tmpPart2(1), tmpPart2(1).ToLower) = "text/plain" Then
                                     bodyStr = HeaderStr & tmpPart2(1).Substring(0, tmpPart2(1).IndexOf(vbCrLf & vbCrLf))
                                     BodyStrL = tmpPart2(1).Substring(tmpPart2(1).IndexOf(vbCrLf & vbCrLf) + 4)
@@ -632,7 +632,7 @@ Line10:
                                 If String.IsNullOrEmpty(result) Then
                                     result = HeaderStr & vbCrLf & vbCrLf & chk
                                 Else
-                                    result = HeaderStr & vbCrLf & vbCrLf & result & vbCrLf & vbCrLf & chk
+                                    result = result & vbCrLf & vbCrLf & chk
                                 End If
                             End If
                         End If

@@ -60,7 +60,7 @@ Partial Module Module_Main
 
         ' The first entry gets a start time before the loop begins, and each rule stamps its own
         ' time again further down.
-        rtnInfo(1).execDate = Now
+        rtnInfo(0).execDate = Now
 
         Do Until dr.Read() = False
 

@@ -372,9 +372,9 @@ CharsetError:
 
             Dim posOp As Integer
             ' This cuts at the last "." so the terminator dot is dropped before the CRLF "." CRLF
-            ' replacement.
+            ' replacement. A reply with no "." is kept whole.
             posOp = tmpMailText.LastIndexOf(".")
-            tmpMailText = tmpMailText.Substring(0, posOp)
+            If posOp >= 0 Then tmpMailText = tmpMailText.Substring(0, posOp)
             tmpHeader = Replace(tmpMailText, vbCrLf & "." & vbCrLf, vbCrLf)
 
             SendData("RETR " & lngMailNo.ToString & vbCrLf)
@@ -474,7 +474,7 @@ CharsetError:
 
             Dim posOp As Integer
             posOp = tmpMailText.LastIndexOf(".")
-            tmpMailText = tmpMailText.Substring(0, posOp)
+            If posOp >= 0 Then tmpMailText = tmpMailText.Substring(0, posOp)
             tmpHeader = Replace(tmpMailText, vbCrLf & "." & vbCrLf, vbCrLf)
 
             '再度 取得コマンド発行

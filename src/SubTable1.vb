@@ -38,9 +38,9 @@ Module SubTable1
                 If sub2EndPos = 0 Then
                     sub2EndPos = Len(tmpStr)
                 End If
-                ' Only a label at the start of a line, right after CR LF, opens a block. The same
-                ' text inside a line is passed over.
-                If Mid(tmpStr, FromPos - 2, 2) = vbCrLf Then
+                ' Only a label at the start of a line, right after CR LF or at the text start, opens
+                ' a block. The same text inside a line is passed over.
+                If Mid(vbCrLf & tmpStr, FromPos, 2) = vbCrLf Then
                     Dim tmpParam As String
                     tmpParam = Mid(tmpStr, FromPos, i - FromPos)
                     setSubTextData(tmpParam)
@@ -69,6 +69,7 @@ Module SubTable1
             End If
             setSubTableData = retParam
         Catch ex As System.Exception
+            setSubTableData = -104
         End Try
 
     End Function
@@ -548,8 +549,8 @@ getSubExcelFieldName_err:
     End Function
     ''' <summary>
     ''' Builds one parameterised INSERT into SubTable1Name from the schema1 columns that received a
-    ''' value, adds the main link column, and runs it. Returns 0 on success and -109 when the
-    ''' follow-up MAX read fails. A dbFileTypeFlag value outside the listed cases inserts nothing.
+    ''' value, adds the main link column, and runs it. Returns 0 on success, -109 when the
+    ''' follow-up MAX read fails and -104 when the insert fails. A dbFileTypeFlag value outside the listed cases inserts nothing.
     ''' </summary>
     Public Function addSubNewData() As Short
         Dim sqlStr As String
@@ -1067,6 +1068,7 @@ getSubExcelFieldName_err:
             End If
         Catch ex As Exception
             ' エラー処理
+            addSubNewData = -104
         End Try
     End Function
 End Module

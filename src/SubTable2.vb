@@ -74,14 +74,14 @@ Module SubTable2
             End While
 
             ' -107 is returned when no segment was taken. Otherwise only the last addSubNewData2
-            ' result is returned. An exception anywhere above leaves the result at 0.
+            ' result is returned. An exception anywhere above returns -104.
             If addCount = 0 Then
                 setSubTableData2 = -107
             Else
                 setSubTableData2 = addResult
             End If
         Catch ex As Exception
-
+            setSubTableData2 = -104
         End Try
     End Function
 

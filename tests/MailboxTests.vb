@@ -172,17 +172,20 @@ Public Class MailboxTests
         IO.File.Delete(file)
     End Sub
 
-    ' The server ends the session partway through a mail: the fetch ends with what came. A proxy
-    ' passes the session on to dovecot, but of RETR's answer it passes all but the last 7 bytes
-    ' (the body's last "。", its line end and the end mark), and then closes.
-    <Fact>
-    Public Sub BodyCutOffByTheServerEndsTheFetch()
+    ' The server ends the session partway through a mail, or sends only the first line of TOP's
+    ' answer and then nothing (the read gives up after 10 s): the fetch goes on with what came. A
+    ' proxy passes the session on to dovecot, but of RETR's answer it passes all but the last 7
+    ' bytes (the body's last "。", its line end and the end mark), and then closes.
+    <Theory>
+    <InlineData("RETR", "シフトJISの本文")>
+    <InlineData("TOP", "シフトJISの本文。")>
+    Public Sub BodyCutOffByTheServerEndsTheFetch(command As String, body As String)
         Profile(ssl:=False)
         Mailbox(Japanese)
         Dim proxy As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 1112)
         proxy.Start()
         Sql(defNbitFile, "UPDATE ConnectRule SET Pop3Port = 1112 WHERE SettingName = 'メールボックス'")
-        Dim cut As Boolean
+        Dim cut, armed As Boolean
         Dim pass As New Threading.Thread(Sub()
                                              Using client As Net.Sockets.TcpClient = proxy.AcceptTcpClient(), server As New Net.Sockets.TcpClient("127.0.0.1", 1110)
                                                  Dim c As Net.Sockets.NetworkStream = client.GetStream(), s As Net.Sockets.NetworkStream = server.GetStream()
@@ -192,9 +195,15 @@ Public Class MailboxTests
                                                                                       Do While m > 0
                                                                                           If Not cut Then c.Write(b, 0, m) Else got.AddRange(b.Take(m))
                                                                                           If cut AndAlso Text.Encoding.ASCII.GetString(got.ToArray()).EndsWith(vbCrLf & "." & vbCrLf) Then
-                                                                                              c.Write(got.ToArray(), 0, got.Count - 7)
-                                                                                              client.Close()
-                                                                                              Exit Do
+                                                                                              If command = "TOP" Then
+                                                                                                  c.Write(got.ToArray(), 0, Text.Encoding.ASCII.GetString(got.ToArray()).IndexOf(vbCrLf) + 2)
+                                                                                                  got.Clear()
+                                                                                                  cut = False
+                                                                                              Else
+                                                                                                  c.Write(got.ToArray(), 0, got.Count - 7)
+                                                                                                  client.Close()
+                                                                                                  Exit Do
+                                                                                              End If
                                                                                           End If
                                                                                           m = s.Read(b, 0, b.Length)
                                                                                       Loop
@@ -204,7 +213,7 @@ Public Class MailboxTests
                                                  Try
                                                      Dim n As Integer = c.Read(buf, 0, buf.Length)
                                                      Do While n > 0
-                                                         If Text.Encoding.ASCII.GetString(buf, 0, n).StartsWith("RETR") Then cut = True
+                                                         If Text.Encoding.ASCII.GetString(buf, 0, n).StartsWith(command) AndAlso armed Then cut = True
                                                          s.Write(buf, 0, n)
                                                          n = c.Read(buf, 0, buf.Length)
                                                      Loop
@@ -217,8 +226,9 @@ Public Class MailboxTests
         Dim f As FMailDel = Fetched()
         Assert.Equal(3, f.MailHeaderList.Items.Count)
         SelectOnly(f, 1)
+        armed = True                                                  ' the list's own TOPs pass
         Assert.Empty(Answering(Sub() f.ToolStripButton2.PerformClick()))
-        Assert.EndsWith(vbCrLf & vbCrLf & "シフトJISの本文", f.txtHonbun.Text)
+        Assert.EndsWith(vbCrLf & vbCrLf & body, f.txtHonbun.Text)
         proxy.Stop()
     End Sub
 

@@ -52,7 +52,8 @@ Public Class ReceiveTests
     ' body part when contentType is multipart. Folded puts the values of From, Subject and To
     ' (then with a name, 受付) on the next line.
     Private Shared Sub Put(body As String, Optional charset As String = "ISO-2022-JP", Optional cte As String = "7bit",
-                           Optional contentType As String = "text/plain", Optional dateText As String = Nothing, Optional folded As Boolean = False)
+                           Optional contentType As String = "text/plain", Optional dateText As String = Nothing, Optional folded As Boolean = False,
+                           Optional qSubject As String = Nothing)
         Dim enc As Text.Encoding = If(charset = "ISO-2022-JP" Or charset = "", Jis, If(charset = "Shift_JIS", Sjis, Utf8))
         Dim bytes As Byte() = enc.GetBytes(body.Replace(vbLf, vbCrLf))
         Dim text As String
@@ -69,6 +70,9 @@ Public Class ReceiveTests
             "Message-ID: <" & Guid.NewGuid().ToString("N") & "@example.jp>" & vbCrLf & "MIME-Version: 1.0" & vbCrLf &
             If(contentType.StartsWith("multipart"), "Content-Type: " & contentType & vbCrLf & vbCrLf & body,
                "Content-Type: " & contentType & If(charset = "", "", "; charset=" & charset) & vbCrLf & "Content-Transfer-Encoding: " & cte & vbCrLf & vbCrLf & text)
+        ' qSubject: sender and subject as UTF-8 Q words, the subject given in its encoded form.
+        If qSubject IsNot Nothing Then head = head.Replace("From: =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("山田")) & "?=", "From: =?utf-8?q?" & String.Concat(Utf8.GetBytes("山田").Select(Function(b) "=" & b.ToString("X2"))) & "?=").Replace(
+            "Subject: =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("注文です")) & "?=", "Subject: =?utf-8?q?" & qSubject & "?=")
         If folded Then head = head.Replace("From: ", "From:" & vbCrLf & " ").Replace("Subject: ", "Subject:" & vbCrLf & " ").Replace("To: ", "To:" & vbCrLf & " =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("受付")) & "?= ")
         mailNo += 1
         Dim name As String = Path.Combine(Box, "Maildir", "new", DateTime.UtcNow.Ticks & "." & mailNo.ToString("D6") & ".rcv")
@@ -114,10 +118,17 @@ Public Class ReceiveTests
         Put("  氏名:字下げ 太郎")                                            ' an indented label
         Put("氏名:折り返し 太郎", folded:=True)
         Put("氏名:既定 太郎", charset:="")
+        ' In multipart/mixed, an alternative that puts HTML before the text.
+        Put("--b4" & vbCrLf & "Content-Type: multipart/alternative; boundary=""b5""" & vbCrLf & vbCrLf & "--b5" & vbCrLf & "Content-Type: text/html; charset=UTF-8" & vbCrLf & vbCrLf & "<p>ご注文ありがとうございます。</p>" & vbCrLf &
+            "--b5" & vbCrLf & "Content-Type: text/plain; charset=ISO-2022-JP" & vbCrLf & vbCrLf & Raw.GetString(Jis.GetBytes("氏名:エイチティーエムエル 太郎")) & vbCrLf & "--b5--" & vbCrLf & "--b4--" & vbCrLf, contentType:="multipart/mixed; boundary=""b4""")
         Receive()
-        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎", "折り返し 太郎", "既定 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
+        Assert.Equal({"ジス 太郎", "シフトジス 太郎", "ユーティーエフ 太郎", "ベース64 太郎", "キューピー 太郎", "キューピー 次郎", "マルチ 太郎", "ベース64 次郎", "ベース64 次郎", "字下げ 太郎", "折り返し 太郎", "既定 太郎", "エイチティーエムエル 太郎"}, Rows("orders", "氏名").Select(Function(r) CStr(r(0))))
         Assert.All(Rows("orders", "Subject, [From]"), Sub(r) Assert.Equal("注文です|山田<yamada@example.jp>", String.Join("|", r)))
         Assert.Equal("受付receive@example.jp", Rows("orders", "[To]")(10)(0))
+        ' A UTF-8 Q subject on its own line, after a sender in a UTF-8 Q word; "_" is a space.
+        Put("氏名:キュー 三郎", qSubject:="=E6=B3=A8=E6=96=87_=E3=81=A7=E3=81=99")
+        Receive()
+        Assert.Equal("注文 です", Rows("orders", "Subject").Last()(0))
     End Sub
 
     <Fact>
@@ -178,7 +189,7 @@ Public Class ReceiveTests
     <Fact>
     Public Sub SubTablesTakeOneRowPerBlockLinkedToTheirParent()
         Sql(target, "CREATE TABLE orders (注文No INTEGER PRIMARY KEY AUTOINCREMENT, 氏名 TEXT(255))")
-        Sql(target, "CREATE TABLE items (品名 TEXT(255), 数量 TEXT(255), 備考 MEMO, 注文No LONG, 明細No INTEGER PRIMARY KEY AUTOINCREMENT)")
+        Sql(target, "CREATE TABLE items (品名 TEXT(255) UNIQUE, 数量 TEXT(255), 備考 MEMO, 注文No LONG, 明細No INTEGER PRIMARY KEY AUTOINCREMENT)")
         Sql(target, "CREATE TABLE colors (色 TEXT(255), 明細No LONG, ID INTEGER PRIMARY KEY AUTOINCREMENT)")
         File.WriteAllText(Path.Combine(dir, "sub1.csv"), """品名："",""品名""" & vbCrLf & """数量："",""数量""" & vbCrLf & """備考："",""備考""" & vbCrLf, Utf8)
         File.WriteAllText(Path.Combine(dir, "sub2.csv"), """色＝"",""色""" & vbCrLf, Utf8)
@@ -204,6 +215,11 @@ Public Class ReceiveTests
         Assert.StartsWith("赤い", CStr(items(0)(2)))
         Assert.DoesNotContain("みかん", CStr(items(0)(2)))
         Assert.Equal({"赤|" & items(0)(4), "青|" & items(0)(4), "橙|" & items(1)(4)}, Rows("colors", "色, 明細No").Select(Function(r) r(0) & "|" & r(1)))
+        ' A block that sub table 1 refuses (品名 is unique) fails the mail, and the first mail, read
+        ' again.
+        Put("氏名:鈴木" & vbLf & "品名：りんご")
+        Receive()
+        Assert.Equal("2通エラー。", Sql(eventLogFileName, "SELECT Result FROM eventLog").Last()(0))
     End Sub
 
     <Fact>
@@ -244,6 +260,12 @@ Public Class ReceiveTests
             Assert.Equal("品名,数量", Sjis.GetString(File.ReadAllBytes(CStr(r(2)))))
             Assert.Equal({1, 2, 3}, File.ReadAllBytes(CStr(r(3))).Select(Function(b) CInt(b)))
         Next
+        ' Two text parts: the stored body begins with the first one's text, without the mail's
+        ' header again.
+        Put("--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & vbCrLf & Raw.GetString(Utf8.GetBytes("氏名:二部 太郎")) & vbCrLf &
+            "--b2" & vbCrLf & "Content-Type: text/plain; charset=UTF-8" & vbCrLf & vbCrLf & "PS" & vbCrLf & "--b2--" & vbCrLf, contentType:="multipart/mixed; boundary=""b2""")
+        Receive()
+        Assert.StartsWith("氏名:二部 太郎", CStr(Rows("msgs", "Body").Last()(0)))
     End Sub
 
     <Fact>
@@ -430,6 +452,12 @@ Public Class ReceiveTests
             Assert.Equal(1, results())
             Assert.Equal("間隔", Rows("orders", "氏名").Single()(0))
             Assert.InRange(nextExecTime, Now.AddMinutes(4.5), Now.AddMinutes(5))
+            ' With no rule to run, the next time counts from this run too.
+            Sql(defNbitFile, "UPDATE ConnectRule SET Validity=0 WHERE ID=?", id)
+            nextExecTime = Now.AddSeconds(-1)
+            tick()
+            Assert.InRange(nextExecTime, Now.AddMinutes(4.5), Now.AddMinutes(5))
+            Sql(defNbitFile, "UPDATE ConnectRule SET Validity=1 WHERE ID=?", id)
 
             Dim daily As Date = Now.AddMinutes(-30)
             daily = daily.Date.AddHours(daily.Hour).AddMinutes(daily.Minute)

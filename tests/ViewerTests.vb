@@ -182,6 +182,10 @@ Public Class ViewerTests
                                               Assert.Equal({"全てのデータを削除しますがよろしいですか？", "全てのデータを削除しました。"}, Answering(Sub() f.mnuAllDel.PerformClick()))
                                           End Sub)
         Assert.Equal({"佐藤", "伊藤"}, Sql(target, "SELECT Name FROM Orders ORDER BY ID").Select(Function(r) r(0)))
+        ' A field the table does not have opens no view.
+        Dim opened As Boolean
+        Modal(Of FTrueData)(Menu("Access注文", "Orders", "Gone").TrueRecord, Sub(f) opened = True)
+        Assert.False(opened)
     End Sub
 
     <Fact>

@@ -196,7 +196,7 @@ Public Class MailboxTests
                                                                                           If Not cut Then c.Write(b, 0, m) Else got.AddRange(b.Take(m))
                                                                                           If cut AndAlso Text.Encoding.ASCII.GetString(got.ToArray()).EndsWith(vbCrLf & "." & vbCrLf) Then
                                                                                               If command = "TOP" Then
-                                                                                                  c.Write(got.ToArray(), 0, Text.Encoding.ASCII.GetString(got.ToArray()).IndexOf(vbCrLf) + 2)
+                                                                                                  c.Write(got.ToArray(), 0, got.IndexOf(10) + 1)        ' up to the first LF
                                                                                                   got.Clear()
                                                                                                   cut = False
                                                                                               Else

@@ -64,15 +64,13 @@ Public Class ReceiveTests
         Else
             text = Raw.GetString(bytes)
         End If
-        Dim head As String = "From: =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("山田")) & "?= <yamada@example.jp>" & vbCrLf &
-            "To: receive@example.jp" & vbCrLf & "Subject: =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("注文です")) & "?=" & vbCrLf &
+        ' qSubject: sender and subject as UTF-8 Q words, the subject given in its encoded form.
+        Dim head As String = "From: " & If(qSubject Is Nothing, "=?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("山田")), "=?utf-8?q?" & String.Concat(Utf8.GetBytes("山田").Select(Function(b) "=" & b.ToString("X2")))) & "?= <yamada@example.jp>" & vbCrLf &
+            "To: receive@example.jp" & vbCrLf & "Subject: " & If(qSubject Is Nothing, "=?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("注文です")), "=?utf-8?q?" & qSubject) & "?=" & vbCrLf &
             "Date: " & If(dateText, Now.ToString("ddd, dd MMM yyyy HH:mm:ss +0900", Globalization.CultureInfo.InvariantCulture)) & vbCrLf &
             "Message-ID: <" & Guid.NewGuid().ToString("N") & "@example.jp>" & vbCrLf & "MIME-Version: 1.0" & vbCrLf &
             If(contentType.StartsWith("multipart"), "Content-Type: " & contentType & vbCrLf & vbCrLf & body,
                "Content-Type: " & contentType & If(charset = "", "", "; charset=" & charset) & vbCrLf & "Content-Transfer-Encoding: " & cte & vbCrLf & vbCrLf & text)
-        ' qSubject: sender and subject as UTF-8 Q words, the subject given in its encoded form.
-        If qSubject IsNot Nothing Then head = head.Replace("From: =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("山田")) & "?=", "From: =?utf-8?q?" & String.Concat(Utf8.GetBytes("山田").Select(Function(b) "=" & b.ToString("X2"))) & "?=").Replace(
-            "Subject: =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("注文です")) & "?=", "Subject: =?utf-8?q?" & qSubject & "?=")
         If folded Then head = head.Replace("From: ", "From:" & vbCrLf & " ").Replace("Subject: ", "Subject:" & vbCrLf & " ").Replace("To: ", "To:" & vbCrLf & " =?ISO-2022-JP?B?" & Convert.ToBase64String(Jis.GetBytes("受付")) & "?= ")
         mailNo += 1
         Dim name As String = Path.Combine(Box, "Maildir", "new", DateTime.UtcNow.Ticks & "." & mailNo.ToString("D6") & ".rcv")
